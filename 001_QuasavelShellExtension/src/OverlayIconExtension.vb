@@ -1,0 +1,97 @@
+Imports Quasavel.Win32
+Imports Quasavel.Win32.Shell32
+Imports System.Runtime.InteropServices
+Imports System.Text
+
+''' <summary>
+''' Registration keys are named after these DisplayName and Guid values, so changing either after
+''' registering leaves the old entries in place.
+''' </summary>
+<Guid("5D0FC981-D9EB-41f2-A419-9477F1429F38"), ComVisible(True), System.ComponentModel.DisplayName("Quasavel Overlay Icon")>
+Public Class OverlayIconExtension
+    Implements IShellOverlayIdentifier
+
+    Function GetOverlayInfo(ByVal pwszIconFile As System.IntPtr, ByVal cchMax As Integer, ByRef pIndex As Integer, ByRef pdwFlags As ISIOI) As HRESULT Implements IShellOverlayIdentifier.GetOverlayInfo
+
+        Dim s As String = Environment.RegistryInfo(Environment.RegistryInfoType.NetworkPath)
+        ' cchMax counts UTF-16 characters, so the buffer is two bytes per character; it starts
+        ' zeroed, so the bytes after the path terminate the string.
+        Dim iconPath As Byte() = New Byte(cchMax * 2 - 1) {}
+        Encoding.Unicode.GetBytes(s, 0, s.Length, iconPath, 0)
+        System.Runtime.InteropServices.Marshal.Copy(iconPath, 0, pwszIconFile, iconPath.Length)
+
+        ' Index 0 picks the first icon in the file named above.
+        pIndex = 0
+        pdwFlags = ISIOI.ISIOI_ICONFILE Or ISIOI.ISIOI_ICONINDEX
+
+        Return HRESULT.S_OK
+    End Function
+
+    Function GetPriority(ByRef pPriority As Integer) As HRESULT Implements IShellOverlayIdentifier.GetPriority
+        ' Zero is the highest overlay priority the shell accepts.
+        pPriority = 0
+        Return HRESULT.S_OK
+    End Function
+
+    Function IsMemberOf(ByVal pwszPath As String, ByVal dwAttrib As Integer) As HRESULT Implements IShellOverlayIdentifier.IsMemberOf
+        ' S_FALSE for every path, so this handler never draws its overlay on any item.
+        Return HRESULT.S_FALSE
+    End Function
+
+
+    <ComRegisterFunction()>
+    Private Shared Sub RegisterServer(ByVal str1 As String)
+        Try
+            Dim displayName As String = Nothing
+            Dim objs As Object() = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
+            If objs.Length = 1 Then
+                displayName = (TryCast(objs(0), System.ComponentModel.DisplayNameAttribute)).DisplayName
+            End If
+
+            Dim guid As String = Nothing
+            objs = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.Runtime.InteropServices.GuidAttribute), False)
+            If objs.Length = 1 Then
+                guid = [String].Format("{{{0}}}", TryCast(objs(0), System.Runtime.InteropServices.GuidAttribute).Value)
+            End If
+
+            If [String].IsNullOrEmpty(guid) OrElse [String].IsNullOrEmpty(displayName) Then
+                Throw New System.Exception("Guid and DisplayName Attributes Must be set")
+            End If
+
+
+            ' The subkey is named after the display name and its default value is the braced GUID,
+            ' e.g. "{5D0FC981-D9EB-41f2-A419-9477F1429F38}". Errors are swallowed, so registration
+            ' carries on.
+            My.Computer.Registry.SetValue(String.Format("HKEY_LOCAL_MACHINE\Software\Microsoft\Windows\CurrentVersion\Explorer\ShellIconOverlayIdentifiers\{0}", displayName), "", guid)
+        Catch
+        End Try
+    End Sub
+
+    <ComUnregisterFunction()>
+    Private Shared Sub UnregisterServer(ByVal str1 As String)
+        Dim displayName As String = Nothing
+        Dim objs As Object() = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
+        If objs.Length = 1 Then
+            displayName = (TryCast(objs(0), System.ComponentModel.DisplayNameAttribute)).DisplayName
+        End If
+
+        Dim guid As String = Nothing
+        objs = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.Runtime.InteropServices.GuidAttribute), False)
+        If (objs.Length = 1) Then
+            guid = [String].Format("{{{0}}}", TryCast(objs(0), GuidAttribute).Value)
+        End If
+
+        ' Unlike registration, missing attributes throw here before the registry is touched.
+        If [String].IsNullOrEmpty(guid) OrElse [String].IsNullOrEmpty(displayName) Then
+            Throw New System.Exception("Guid and DisplayName Attributes Must be set")
+        End If
+
+        Try
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\ShellIconOverlayIdentifiers", True)
+                key.DeleteSubKey(displayName)
+            End Using
+        Catch ex As Exception
+        End Try
+    End Sub
+
+End Class
