@@ -53,10 +53,11 @@ Namespace Quasavel.IPCCore
         ''' Serves a new Channel at the endpoint and returns it, so the caller can handle its events.
         ''' </summary>
         Public Shared Function Host() As Channel
-            Dim Address As New Uri(Endpoint)
-            RegisterChannel(Address.Host)
+            ' Split by hand: Uri lower-cases the host, and the port name is case-sensitive here.
+            Dim Address As String() = Endpoint.Substring(Endpoint.IndexOf("://") + 3).Split({"/"c}, 2)
+            RegisterChannel(Address(0))
             Dim Service As New Channel
-            RemotingServices.Marshal(Service, Address.AbsolutePath.TrimStart("/"c), GetType(Channel))
+            RemotingServices.Marshal(Service, Address(1), GetType(Channel))
             Return Service
         End Function
 
