@@ -20,9 +20,10 @@ Public Class ChannelTests
         Implements IDisposable
         Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
         Private ReadOnly _Process As Process
+        Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
 
         Public Sub New()
-            Dim Endpoint As String = String.Format("ipc://QuasavelTests{0}/Channel", Guid.NewGuid.ToString("N"))
+            Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
             Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
             Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
             Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
@@ -37,6 +38,9 @@ Public Class ChannelTests
         Public Sub Dispose() Implements IDisposable.Dispose
             _Process.Kill()
             _Process.WaitForExit()
+            Directory.Delete(Root, True)
+            ' Under Mono the port is a socket file in the temp folder.
+            File.Delete(Path.Combine(Path.GetTempPath, _PortName))
         End Sub
     End Class
 
