@@ -218,7 +218,7 @@ Public Class ServiceState
         If TypeOf Value Is Byte() Then Return String.Format("[{0} bytes]", CType(Value, Byte()).Length)
         If TypeOf Value Is IEnumerable Then Return String.Format("[{0}]", String.Join(", ", CType(Value, IEnumerable).Cast(Of Object).Select(AddressOf Describe)))
         ' The Channel's data types print as their name and what names them.
-        Dim Key As Reflection.PropertyInfo = {"EnglishName", "Caption", "AppName", "Index"}.Select(Function(Name) Value.GetType.GetProperty(Name)).FirstOrDefault(Function(P) P IsNot Nothing)
+        Dim Key As Reflection.PropertyInfo = {"EnglishName", "Caption", "AppName", "InstallingComponentName"}.Select(Function(Name) Value.GetType.GetProperty(Name)).FirstOrDefault(Function(P) P IsNot Nothing)
         If Key IsNot Nothing Then Return String.Format("{0}({1})", Value.GetType.Name, Key.GetValue(Value))
         Return Value.ToString
     End Function
