@@ -142,12 +142,7 @@ Namespace Quasavel.Win32
                 Dim Format As New FORMATETC With {.cfFormat = CF_HDROP, .dwAspect = DVASPECT.DVASPECT_CONTENT, .lindex = -1, .tymed = TYMED.TYMED_HGLOBAL}
                 Dim Medium As STGMEDIUM
                 pDataObj.GetData(Format, Medium)
-                Dim DropFiles As IntPtr = Kernel32.GlobalLock(Medium.unionmember)
-                Try
-                    Paths = ReadDropFiles(DropFiles)
-                Finally
-                    Kernel32.GlobalUnlock(Medium.unionmember)
-                End Try
+                Paths = ReadDropFiles(Medium.unionmember)
             End If
             Initialize()
             Return HRESULT.S_OK
