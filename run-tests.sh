@@ -5,6 +5,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build tests/Quasavel.Tests/Quasavel.Tests.vbproj -nologo -v q -clp:ErrorsOnly || exit 1
 OUT=tests/Quasavel.Tests/bin/Debug
+stubs/native/build.sh "$OUT" || exit 1
 if [ -z "$DISPLAY" ]; then
   Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 & XVFB=$!
   export DISPLAY=:99; sleep 1
