@@ -81,7 +81,7 @@ Public Class FrmOpenWith
     Public Sub New(ByVal FilePath As String)
         ' 設計工具需要此呼叫。
         InitializeComponent()
-        SetIcon(Me)
+        Me.SetIcon()
         ' 在 InitializeComponent() 呼叫之後加入任何初始設定。
         Me.Text = Resource.My.Resources.UI.OpenWith
 
