@@ -105,8 +105,8 @@ Public Class ContextMenuExtension
                             Return
                         End If
                         ' Zero matches means the item is no longer shared. One match is acted
-                        ' on directly. Several matches make the user pick one, and removal is
-                        ' offered only in the single-match path.
+                        ' on directly. Several matches make the user pick one, or pick the
+                        ' sharings to remove.
                         Dim Infos As ChannelHelper.RemovableSharingPathInfo() = ChannelHelper.SharingList(Paths)
                         If Infos.Length = 0 Then
                             MsgBox(LiveResources.ShellExtension.RemovedSharing, vbInformation)
@@ -157,6 +157,10 @@ Public Class ContextMenuExtension
                                                     Process.Start(String.Format("http://www.facebook.com/share.php?src=bm&u={0}&v=3", System.Web.HttpUtility.UrlEncode(URL)))
                                             End Select
                                         End If
+                                    End Using
+                                Case ContextMenuItem.RemoveSharingItem
+                                    Using Remover As New FrmRemoveSharing(Infos)
+                                        Remover.ShowDialog()
                                     End Using
                             End Select
                         End If
