@@ -12,7 +12,6 @@ Namespace My
     ''' collection service of app.config.
     ''' </summary>
     Partial Friend Class MyApplication
-        Private ReadOnly ProcessId As Integer = Process.GetCurrentProcess.Id
         Private ServiceChannel As Channel
         Private DownloadCache As FrmVirtualDiskDownloadCache
         Private WithEvents DownloadTimer As New Timer With {.Interval = 1000}
@@ -72,12 +71,15 @@ Namespace My
 
         ''' <summary>
         ''' The first-run init: Move has already moved the machine or computer in
-        ''' FrmInitSelectSpace, Init initializes the machine and may open the sharing help.
+        ''' FrmInitSelectSpace; Init signs the virtual disk in with the options dialog's choice, which
+        ''' initializes the machine, and may open the sharing help.
         ''' </summary>
         Friend Sub SelectInitType()
             Using SelectInit As New FrmSelectInitType
                 If SelectInit.ShowDialog() <> DialogResult.OK OrElse SelectInit.SelectedInitType <> FrmSelectInitType.InitType.Init Then Return
-                ServiceChannel.OnInitializeMachine(ProcessId)
+                Using Options As New FrmSelectAppShortCutType
+                    Options.ShowDialog()
+                End Using
                 If SelectInit.BrowserShareHelp Then Process.Start(ConfigurationManager.AppSettings("ShareHelpUrl"))
             End Using
         End Sub
