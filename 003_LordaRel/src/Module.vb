@@ -1,0 +1,8 @@
+''' <summary>
+''' Message boxes captioned with the program's title, as the shell extension's [Module] does.
+''' </summary>
+Module [Module]
+    Public Function MsgBox(ByVal Prompt As Object, Optional ByVal Buttons As MsgBoxStyle = MsgBoxStyle.OkOnly) As MsgBoxResult
+        Return Interaction.MsgBox(Prompt, Buttons, Extensions.GetAttribute(Of System.Reflection.AssemblyTitleAttribute)(System.Reflection.Assembly.GetEntryAssembly).Title)
+    End Function
+End Module
