@@ -14,12 +14,12 @@ Namespace My
     Partial Friend Class MyApplication
         Private ServiceChannel As Channel
         Private DownloadCache As FrmVirtualDiskDownloadCache
-        Private WithEvents DownloadTimer As New Timer With {.Interval = 1000}
+        Friend WithEvents DownloadTimer As New Timer With {.Interval = 1000}
 
         Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As StartupEventArgs) Handles Me.Startup
             Connect()
             InstallComponents()
-            If Not ServiceChannel.OnIsInitialized(String.Empty) Then SelectInitType()
+            FirstRunInit()
             DownloadCache = New FrmVirtualDiskDownloadCache
             DownloadTimer.Start()
         End Sub
@@ -70,11 +70,12 @@ Namespace My
         End Sub
 
         ''' <summary>
-        ''' The first-run init: Move has already moved the machine or computer in
+        ''' The first-run init, while the service is not initialized: Move has already moved the machine or computer in
         ''' FrmInitSelectSpace; Init signs the virtual disk in with the options dialog's choice, which
         ''' initializes the machine, and may open the sharing help.
         ''' </summary>
-        Friend Sub SelectInitType()
+        Friend Sub FirstRunInit()
+            If ServiceChannel.OnIsInitialized(String.Empty) Then Return
             Using SelectInit As New FrmSelectInitType
                 If SelectInit.ShowDialog() <> DialogResult.OK OrElse SelectInit.SelectedInitType <> FrmSelectInitType.InitType.Init Then Return
                 Using Options As New FrmSelectAppShortCutType
