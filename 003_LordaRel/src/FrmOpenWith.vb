@@ -17,9 +17,9 @@ Public Class FrmOpenWith
             If Command.Command.UseRunDll Then
                 ' rundll32 takes the quoted DLL path, a comma, then the entry parameter with no
                 ' space between them.
-                ProcessInfo = New ProcessStartInfo("%SystemRoot%\system32\rundll32.exe", String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Parameter))
+                ProcessInfo = New ProcessStartInfo("%SystemRoot%\system32\rundll32.exe", String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Command))
             Else
-                ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Parameter)
+                ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Command)
             End If
             ' A quoted "%1" is replaced first so it is not quoted twice; a bare %1 is then quoted
             ' as well. Both "%1" and %1 become "C:\a b.txt".
