@@ -700,6 +700,10 @@ Public Class OpenWithList
                 If parts1.Item1.Contains(",") Then
                     Dim parts2() As String = parts1.Item1.Split({","c}, 2, StringSplitOptions.None)
                     parts1 = New Tuple(Of String, String)(parts2(0), parts2(1))
+                ElseIf parts1.Item2.StartsWith(",") Then
+                    ' A quoted DLL ends at its closing quote, so the comma starts the rest: for
+                    ' """x.dll"",Entry" Command gets "Entry" as well.
+                    parts1 = New Tuple(Of String, String)(parts1.Item1, parts1.Item2.Substring(1))
                 End If
 
                 _UseRunDll = True
