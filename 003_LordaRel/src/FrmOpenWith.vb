@@ -81,7 +81,7 @@ Public Class FrmOpenWith
     Public Sub New(ByVal FilePath As String)
         ' 設計工具需要此呼叫。
         InitializeComponent()
-        SetIcon(Me)
+        Me.SetIcon()
         ' 在 InitializeComponent() 呼叫之後加入任何初始設定。
         Me.Text = Resource.My.Resources.UI.OpenWith
 
@@ -150,7 +150,8 @@ Public Class FrmOpenWith
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
+            ' Without the service there is no virtual disk, so no drive letter marks Quasavel apps.
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Nothing, Cache)
         End If
     End Sub
 
