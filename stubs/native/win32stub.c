@@ -139,6 +139,25 @@ BOOL InsertMenuItemW(void *menu, UINT item, BOOL byPosition, const MENUITEMINFOW
     return 1;
 }
 
+/* Window parenting for a property page's dialog procedure: the host (the Explorer stand-in)
+ * places the page's control itself, so these only log what they were asked. */
+void *SetParent(void *child, void *parent)
+{
+    stub_log("SetParent(child=%p, parent=%p)", child, parent);
+    return NULL;
+}
+
+void *GetParent(void *hwnd)
+{
+    return NULL;
+}
+
+int32_t SetWindowLongW(void *hwnd, int32_t index, int32_t value)
+{
+    stub_log("SetWindowLong(hwnd=%p, index=%d, value=%d)", hwnd, index, value);
+    return 0;
+}
+
 /* ---- comctl32 ---- */
 typedef struct PROPSHEETPAGEW PROPSHEETPAGEW;
 typedef UINT (*LPFNPSPCALLBACKW)(void *hwnd, UINT msg, PROPSHEETPAGEW *ppsp);
