@@ -40,6 +40,17 @@ Public Module Extensions
         End Using
     End Function
 
+    ''' <summary>
+    ''' Whether the drive is the Quasavel Live virtual disk: its letter is the one the service
+    ''' reports. False when the service cannot be reached.
+    ''' </summary>
+    <Extension()>
+    Public Function IsQuasavelDrive(ByVal Drive As DriveInfo) As Boolean
+        Dim ServiceChannel As Quasavel.IPCCore.Channel = Quasavel.IPCCore.Channel.GetChannel()
+        If ServiceChannel Is Nothing Then Return False
+        Return Char.ToUpperInvariant(Drive.Name(0)) = Char.ToUpperInvariant(ServiceChannel.OnGetVirtualDiskDriveLetter())
+    End Function
+
     Private ReadOnly SizeUnits As String() = {"B", "KB", "MB", "GB", "TB", "PB", "EB"}
 
     ''' <summary>
@@ -73,6 +84,24 @@ Public Module Extensions
         End If
         Return Value
     End Function
+
+    ''' <summary>
+    ''' Adds Item to a list shared between threads, holding the list's lock.
+    ''' </summary>
+    Public Sub SyncAdd(Of T)(ByVal List As ICollection(Of T), ByVal Item As T)
+        SyncLock List
+            List.Add(Item)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Removes Item from a list shared between threads, holding the list's lock.
+    ''' </summary>
+    Public Sub SyncRemove(Of T)(ByVal List As ICollection(Of T), ByVal Item As T)
+        SyncLock List
+            List.Remove(Item)
+        End SyncLock
+    End Sub
 
     ''' <summary>
     ''' The named value (Nothing names the default value) when it is a T; otherwise, and when
