@@ -169,7 +169,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to Other computers of this machine are in the same space.....
+        '''  Looks up a localized string similar to Move the whole machine into this space?....
         '''</summary>
         Friend ReadOnly Property ConfirmTransformAllSpace() As String
             Get
