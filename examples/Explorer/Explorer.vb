@@ -73,7 +73,7 @@ Module Explorer
         Using Key As RegistryKey = Root.OpenSubKey(HandlersKey.Substring(HandlersKey.IndexOf("\"c) + 1))
             For Each Name As String In If(Key Is Nothing, New String() {}, Key.GetSubKeyNames)
                 Dim Clsid As String = CStr(Registry.GetValue(String.Format("{0}\{1}", HandlersKey, Name), "", Nothing))
-                Using Server As RegistryKey = Registry.ClassesRoot.OpenSubKey(String.Format("CLSID\{0}\InprocServer32", Clsid.ToUpperInvariant))
+                Using Server As RegistryKey = Registry.ClassesRoot.OpenSubKey(String.Format("CLSID\{0}\InprocServer32", Clsid))
                     If Server Is Nothing Then Continue For
                     Dim Handler As Object = Assembly.LoadFrom(New Uri(CStr(Server.GetValue("CodeBase"))).LocalPath).CreateInstance(CStr(Server.GetValue("Class")))
                     Console.WriteLine("{0}: {1}", Name, Handler.GetType.FullName)
@@ -93,24 +93,20 @@ Module Explorer
     End Function
 
     ''' <summary>
-    ''' The property sheet: a window with a tab per page; each page's dialog procedure gets
-    ''' WM_INITDIALOG and its control is placed on the tab.
+    ''' The property sheet: a window per page, whose dialog procedure gets WM_INITDIALOG; the
+    ''' page's control fills the window.
     ''' </summary>
     Private Sub ShowPages()
-        Dim Sheet As New Form With {.Text = "Properties", .Size = New Size(420, 480)}
-        Dim Tabs As New TabControl With {.Dock = DockStyle.Fill}
-        Sheet.Controls.Add(Tabs)
         For Each Page As PROPSHEETPAGE In _Pages
-            Dim Tab As New TabPage(Page.pszTitle)
-            Tabs.TabPages.Add(Tab)
+            Dim Sheet As New Form With {.Text = Page.pszTitle, .Size = New Size(420, 480)}
             Page.pfnCallback(IntPtr.Zero, PSPCB.PSPCB_CREATE, Page)
-            Page.pfnDlgProc(Tab.Handle, WindowMessages.WM_INITDIALOG, IntPtr.Zero, IntPtr.Zero)
             Dim PageControl As Control = DirectCast(Page.pfnDlgProc.Target, Control)
             PageControl.Dock = DockStyle.Fill
-            Tab.Controls.Add(PageControl)
+            Sheet.Controls.Add(PageControl)
+            Page.pfnDlgProc(Sheet.Handle, WindowMessages.WM_INITDIALOG, IntPtr.Zero, IntPtr.Zero)
             Console.WriteLine("Page ""{0}"": {1}", Page.pszTitle, String.Join(", ", PageControl.Controls.Cast(Of Control).Select(Function(Child) Child.GetType.Name)))
+            Application.Run(Sheet)
         Next
-        Application.Run(Sheet)
     End Sub
 
     ''' <summary>

@@ -9,8 +9,9 @@ Imports Microsoft.Win32
 
 Module RegAsm
     Function Main(ByVal Args As String()) As Integer
-        Dim Options As String() = Args.Where(Function(Arg) Arg.StartsWith("/")).Select(Function(Arg) Arg.ToLowerInvariant).ToArray
-        Dim AssemblyPath As String = Args.FirstOrDefault(Function(Arg) Not Arg.StartsWith("/"))
+        ' On Linux an absolute path starts with "/" too: an existing file is the assembly.
+        Dim Options As String() = Args.Where(Function(Arg) Arg.StartsWith("/") AndAlso Not IO.File.Exists(Arg)).Select(Function(Arg) Arg.ToLowerInvariant).ToArray
+        Dim AssemblyPath As String = Args.FirstOrDefault(Function(Arg) Not Options.Contains(Arg.ToLowerInvariant))
         Dim Unregister As Boolean = Options.Contains("/unregister") OrElse Options.Contains("/u")
         Dim Silent As Boolean = Options.Contains("/silent") OrElse Options.Contains("/s")
         If Not Options.Contains("/nologo") AndAlso Not Silent Then Console.WriteLine("RegAsm stand-in")
@@ -21,7 +22,7 @@ Module RegAsm
 
         Try
             Dim Target As Assembly = Assembly.LoadFrom(IO.Path.GetFullPath(AssemblyPath))
-            For Each ComType As Type In Target.GetExportedTypes.Where(Function(T) T.IsClass AndAlso Not T.IsAbstract AndAlso Marshal.IsTypeVisibleFromCom(T))
+            For Each ComType As Type In Target.GetExportedTypes.Where(AddressOf IsComClass)
                 Dim ClassKey As String = String.Format("CLSID\{{{0}}}", ComType.GUID.ToString.ToUpperInvariant)
                 Dim KeyString As String = String.Format("HKEY_CLASSES_ROOT\{0}", ClassKey)
                 If Unregister Then
@@ -47,6 +48,14 @@ Module RegAsm
         End Try
         If Not Silent Then Console.WriteLine(If(Unregister, "Types un-registered successfully", "Types registered successfully"))
         Return 0
+    End Function
+
+    ''' <summary>
+    ''' A class RegAsm registers: public, creatable with no arguments, not hidden from COM.
+    ''' </summary>
+    Private Function IsComClass(ByVal T As Type) As Boolean
+        Dim Visible As ComVisibleAttribute = If(T.GetCustomAttribute(Of ComVisibleAttribute)(), T.Assembly.GetCustomAttribute(Of ComVisibleAttribute)())
+        Return T.IsClass AndAlso T.GUID <> Guid.Empty AndAlso Not T.IsAbstract AndAlso Not T.IsGenericType AndAlso T.GetConstructor(Type.EmptyTypes) IsNot Nothing AndAlso (Visible Is Nothing OrElse Visible.Value)
     End Function
 
     ''' <summary>
