@@ -112,7 +112,7 @@ Module Explorer
     ''' <summary>
     ''' The selection as Explorer hands it over: CF_HDROP data, a DROPFILES block with wide names.
     ''' </summary>
-    Private Class DropFilesDataObject
+    Public Class DropFilesDataObject
         Implements IDataObject
         Private ReadOnly _Paths As String()
 

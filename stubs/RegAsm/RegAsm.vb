@@ -7,7 +7,7 @@ Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
-Module RegAsm
+Public Module RegAsm
     Function Main(ByVal Args As String()) As Integer
         ' On Linux an absolute path starts with "/" too: an existing file is the assembly.
         Dim Options As String() = Args.Where(Function(Arg) Arg.StartsWith("/") AndAlso Not IO.File.Exists(Arg)).Select(Function(Arg) Arg.ToLowerInvariant).ToArray

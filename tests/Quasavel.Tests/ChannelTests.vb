@@ -13,37 +13,6 @@ Public Class ChannelTests
     Private Shared ReadOnly HomeRootId As New Guid("8e3fb977-6a8d-4192-af6f-a4f246097bbf")
     Private Shared ReadOnly DocumentsId As New Guid("838014b0-673f-42c4-adbf-5f9300c11b68")
 
-    ''' <summary>
-    ''' A running stand-in; it also points this process's Channel at it.
-    ''' </summary>
-    Private Class StandIn
-        Implements IDisposable
-        Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
-        Private ReadOnly _Process As Process
-        Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
-
-        Public Sub New()
-            Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
-            Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
-            Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-            Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
-            _Process = Process.Start(Info)
-            Dim Waited As Stopwatch = Stopwatch.StartNew
-            While Channel.GetChannel() Is Nothing
-                If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException("The service stand-in did not answer.")
-                Thread.Sleep(100)
-            End While
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Process.Kill()
-            _Process.WaitForExit()
-            Directory.Delete(Root, True)
-            ' Under Mono the port is a socket file in the temp folder.
-            File.Delete(Path.Combine(Path.GetTempPath, _PortName))
-        End Sub
-    End Class
-
     <Fact>
     Public Sub SharingListComesBackThroughTheFilledList()
         Using Service As New StandIn
