@@ -173,6 +173,7 @@ Partial Public Class FrmAppList
         ' on its own thread so the UI thread is not blocked.
         Interlocked.Increment(_WaitingAppRunningCount)
         Cursor = Cursors.AppStarting
+        RecordRun(App)
         Dim thRun As New Thread(Sub()
                                     ' With letter V, EnglishName Foo and DefaultExecutePath
                                     ' "\bin\foo.exe", the path is "V:\$Apps\Foo\bin\foo.exe".
@@ -203,6 +204,7 @@ Partial Public Class FrmAppList
     Private Sub RunApp(App As App, Shortcut As Quasavel.IPCCore.Channel.AppList.Shortcut, RunAs As Boolean)
         Interlocked.Increment(_WaitingAppRunningCount)
         Cursor = Cursors.AppStarting
+        RecordRun(App)
         Dim thRun As New Thread(Sub()
                                     Dim p As Process = Helper.RunProcess(String.Format("{0}:\$Apps\{1}{2}", _VirtualDiskLetter, App.EnglishName, Shortcut.Path), RunAs:=RunAs)
                                 End Sub)

@@ -568,7 +568,7 @@ Partial Public Class FrmAppList
         BeginInvoke(New Action(
                                  Sub()
                                      InitAppList(New ClassificationBase() {RecentlyAppsCategory, AllAppsCategory}, systemclassificationlist.ToArray)
-                                     ShowType = ShowTypes.System
+                                     ShowType = ShowTypes.All
                                      _ProgressTimer.Stop()
                                      CreateBitmap()
                                      Invalidate()

@@ -807,5 +807,158 @@ Namespace My.Resources
                 Return ResourceManager.GetString("WebLoginText", resourceCulture)
             End Get
         End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Recently used.
+        '''</summary>
+        Friend ReadOnly Property Recently() As String
+            Get
+                Return ResourceManager.GetString("Recently", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Default order.
+        '''</summary>
+        Friend ReadOnly Property SortDefault() As String
+            Get
+                Return ResourceManager.GetString("SortDefault", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Name.
+        '''</summary>
+        Friend ReadOnly Property SortName() As String
+            Get
+                Return ResourceManager.GetString("SortName", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Newest first.
+        '''</summary>
+        Friend ReadOnly Property SortTime() As String
+            Get
+                Return ResourceManager.GetString("SortTime", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to App list.
+        '''</summary>
+        Friend ReadOnly Property AppList() As String
+            Get
+                Return ResourceManager.GetString("AppList", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to My apps.
+        '''</summary>
+        Friend ReadOnly Property PersonalizeAppList() As String
+            Get
+                Return ResourceManager.GetString("PersonalizeAppList", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Settings.
+        '''</summary>
+        Friend ReadOnly Property Setting() As String
+            Get
+                Return ResourceManager.GetString("Setting", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to App list provider.
+        '''</summary>
+        Friend ReadOnly Property PersonalizeAppListProvider() As String
+            Get
+                Return ResourceManager.GetString("PersonalizeAppListProvider", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Options.
+        '''</summary>
+        Friend ReadOnly Property Options() As String
+            Get
+                Return ResourceManager.GetString("Options", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Desktop.
+        '''</summary>
+        Friend ReadOnly Property Desktop() As String
+            Get
+                Return ResourceManager.GetString("Desktop", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Start menu.
+        '''</summary>
+        Friend ReadOnly Property StartMenu() As String
+            Get
+                Return ResourceManager.GetString("StartMenu", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Quick launch.
+        '''</summary>
+        Friend ReadOnly Property QuickLaunch() As String
+            Get
+                Return ResourceManager.GetString("QuickLaunch", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Pin to taskbar.
+        '''</summary>
+        Friend ReadOnly Property Pin() As String
+            Get
+                Return ResourceManager.GetString("Pin", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Run as administrator.
+        '''</summary>
+        Friend ReadOnly Property RunAsExecute() As String
+            Get
+                Return ResourceManager.GetString("RunAsExecute", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Categories.
+        '''</summary>
+        Friend ReadOnly Property Classification() As String
+            Get
+                Return ResourceManager.GetString("Classification", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Buy.
+        '''</summary>
+        Friend ReadOnly Property Buy() As String
+            Get
+                Return ResourceManager.GetString("Buy", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Languages.
+        '''</summary>
+        Friend ReadOnly Property Languages() As String
+            Get
+                Return ResourceManager.GetString("Languages", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
