@@ -466,9 +466,8 @@ Partial Public Class FrmAppList
             ElseIf i = _MouseOnClassificationItem Then
                 g.FillRectangle(New SolidBrush(Color.FromArgb(234, 232, 226)), rectItem)
             End If
-            If Not String.IsNullOrEmpty(Classification.BackgroundImageFileName) Then
-                g.DrawImage(My.Resources.Icons.GetBitmap(Classification.BackgroundImageFileName), rectItem.X + 4, rectItem.Y + 2, 32, 32)
-            End If
+            Dim Icon As Bitmap = If(String.IsNullOrEmpty(Classification.BackgroundImageFileName), Nothing, My.Resources.Icons.GetBitmap(Classification.BackgroundImageFileName))
+            If Icon IsNot Nothing Then g.DrawImage(Icon, rectItem.X + 4, rectItem.Y + 2, 32, 32)
             DrawText(g, Classification.LocalName, 9.0F, Classification Is SelectedClassification, New Rectangle(rectItem.X + 40, rectItem.Y, rectItem.Width - 44, rectItem.Height), If(Classification Is SelectedClassification, Color.White, Color.FromArgb(62, 58, 57)), TextFormatFlags.Left Or TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
         Next
         g.Clip = OldClip
@@ -630,9 +629,16 @@ Partial Public Class FrmAppList
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
         MyBase.OnResize(e)
+        If SearchTextBox IsNot Nothing Then LayoutWindow()
+    End Sub
+
+    ''' <summary>
+    ''' Fits the columns, the frame and the search box to the window's size.
+    ''' </summary>
+    Private Sub LayoutWindow()
         ClassificationBase.Columns = GetAppListPosition().Width \ MinimumColumnWidth
         CreateBitmap()
-        If SearchTextBox IsNot Nothing Then SearchTextBox.Bounds = GetSearchTextBoxPosition()
+        SearchTextBox.Bounds = GetSearchTextBoxPosition()
         Invalidate()
     End Sub
 

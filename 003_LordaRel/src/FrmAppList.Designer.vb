@@ -93,7 +93,7 @@ Partial Public Class FrmAppList
         Me.SetIcon()
         Text = My.Resources.UI.FrmAppListTitle
         InitBoxList()
-        CreateBitmap()
+        LayoutWindow()
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
