@@ -627,9 +627,17 @@ Partial Public Class FrmAppList
         Next
     End Sub
 
-    Protected Overrides Sub OnResize(ByVal e As EventArgs)
-        MyBase.OnResize(e)
+    Protected Overrides Sub OnClientSizeChanged(ByVal e As EventArgs)
+        MyBase.OnClientSizeChanged(e)
         If SearchTextBox IsNot Nothing Then LayoutWindow()
+    End Sub
+
+    ''' <summary>
+    ''' The window's client size is final once its handle exists.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        LayoutWindow()
     End Sub
 
     ''' <summary>
