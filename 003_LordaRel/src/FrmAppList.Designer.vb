@@ -36,9 +36,12 @@ Partial Public Class FrmAppList
     Private _LastMousePosition As Point
     Private Shared _WaitingAppRunningCount As Integer
     ''' <summary>
-    ''' The share targets: name, address format ({0} the app's English name), icon.
+    ''' The share targets: name, address format ({0} the app's page, {1} its name, both
+    ''' URL-encoded), icon.
     ''' </summary>
-    Private ReadOnly _ShareList As Tuple(Of String, String, Bitmap)() = {}
+    Private ReadOnly _ShareList As Tuple(Of String, String, Bitmap)() = {
+        Tuple.Create(Of String, String, Bitmap)("Plurk", "http://www.plurk.com/m?content={0}+({1})&qualifier=shares", Nothing),
+        Tuple.Create(Of String, String, Bitmap)("Facebook", "https://www.facebook.com/share.php?src=bm&u={0}&v=3", Nothing)}
     ''' <summary>
     ''' The window's frame, drawn under the boxes; made anew for each size.
     ''' </summary>
