@@ -136,9 +136,9 @@ Public Class FrmAppListOrganizeCategories
 
             If frmCategoryEditor.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 ' Tuple items are read-only, so the entry is replaced rather than changed in
-                ' place.
+                ' place; it keeps its ID, so the category keeps its apps.
                 CategoryListBox.Items(CategoryListBox.SelectedIndex) =
-                    Tuple.Create(Guid.NewGuid, frmCategoryEditor.CategoryName, frmCategoryEditor.IconName)
+                    Tuple.Create(selected.Item1, frmCategoryEditor.CategoryName, frmCategoryEditor.IconName)
             End If
         End Using
     End Sub

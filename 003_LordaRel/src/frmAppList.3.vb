@@ -616,25 +616,25 @@ Partial Public Class FrmAppList
                 ' The category lists and the service's category list are only updated when at
                 ' least one category was picked.
                 If checkdic.Count > 0 Then
-                    ' Fresh CustomizeCategory objects are built from each returned (ID, name,
-                    ' image file) tuple.
-                    Dim selectedcategory = checkdic.Values.Select(Function(t) New CustomizeCategory(t.Item1, t.Item2, t.Item3)).ToArray
+                    ' The listed category of each returned ID; a fresh CustomizeCategory is built
+                    ' only from a (ID, name, image file) tuple the list lacks.
+                    Dim selectedcategory = checkdic.Values.Select(Function(t) If(CustomizeClassificationList.FirstOrDefault(Function(category) category.ID = t.Item1), New CustomizeCategory(t.Item1, t.Item2, t.Item3))).ToArray
                     App.CustomizeCategories.AddRange(selectedcategory)
                     ' In the custom view the on-screen classification list is replaced. In the
                     ' system view only the list sent to the service grows.
                     If ShowType = ShowTypes.Customize Then
-                        Dim list = CustomizeClassificationList.ToList
-                        ' Inserts the new categories just before the last entry, so with four
-                        ' entries they land at index 3 and the former last entry moves to the end.
-                        ' The list must hold at least one entry or InsertRange throws.
-                        list.InsertRange(list.Count - 1, selectedcategory)
+                        Dim list = _ClassificationList.ToList
+                        ' Inserts the categories it does not hold yet just before the last entry, so
+                        ' with four entries they land at index 3 and the former last entry moves to
+                        ' the end. The list must hold at least one entry or InsertRange throws.
+                        list.InsertRange(list.Count - 1, selectedcategory.Where(Function(category) Not list.Contains(category)))
                         _ClassificationList = list.ToArray
                         ' The parameter is passed ByVal, so this reassignment only changes the
                         ' array sent to the service below. The caller's array is left as it was.
-                        CustomizeClassificationList = list.Where(Function(t) TypeOf t Is CustomizeCategory) _
+                        CustomizeClassificationList = list.OfType(Of CustomizeCategory) _
                             .ToArray
                     Else
-                        CustomizeClassificationList = CustomizeClassificationList.Concat(selectedcategory).ToArray
+                        CustomizeClassificationList = CustomizeClassificationList.Union(selectedcategory).ToArray
                     End If
                     ' Sends the whole custom category list, not just the new entries.
                     ipcChannel.OnUpdateAppListCategories(
@@ -644,12 +644,12 @@ Partial Public Class FrmAppList
                             Function(category As CustomizeCategory) CType(category, Channel.AppListCategory)))
                 End If
 
-                ' Sends the picked category IDs for this app, identified by its English name. This
-                ' runs even when nothing was picked.
+                ' Sends the IDs of every category the app now belongs to, the held and the picked
+                ' ones, identified by its English name. This runs even when nothing was picked.
                 ipcChannel.OnUpdateAppCategories(
                        Process.GetCurrentProcess.Id,
                        App.EnglishName,
-                       Array.ConvertAll(CategorySelector.SelectedCategories, Function(t) t.Item1))
+                       App.CustomizeCategories.Select(Function(t) t.ID).ToArray)
 
                 ' Adds the app, stamped with the current UTC time, to each of its categories that
                 ' does not already hold an app with the same English name. The name match is

@@ -248,6 +248,8 @@ Namespace Quasavel.IPCCore
         Public Event GetAppListCategories As EventHandler(Of ChannelEventArgs)
         Public Event UpdateAppListCategories As EventHandler(Of ChannelEventArgs)
         Public Event UpdateAppCategories As EventHandler(Of ChannelEventArgs)
+        Public Event GetAppListType As EventHandler(Of ChannelEventArgs)
+        Public Event SetAppListType As EventHandler(Of ChannelEventArgs)
         Public Event GetOpenWithAppList As EventHandler(Of ChannelEventArgs)
         Public Event GetAppOpenActionsWithExtensions As EventHandler(Of ChannelEventArgs)
         Public Event GetAppFlowDatas As EventHandler(Of ChannelEventArgs)
@@ -321,6 +323,15 @@ Namespace Quasavel.IPCCore
         ''' </summary>
         Public Sub OnUpdateAppCategories(ByVal ProcessId As Integer, ByVal EnglishName As String, ByVal CategoryIds As Guid())
             Raise(UpdateAppCategoriesEvent, "OnUpdateAppCategories", New ChannelEventArgs(ProcessId, EnglishName, CategoryIds))
+        End Sub
+        ''' <summary>
+        ''' Where the app list's shortcuts run from, as the virtual disk signed in with it.
+        ''' </summary>
+        Public Function OnGetAppListType(ByVal ProcessId As Integer) As AppListType
+            Return Raise(GetAppListTypeEvent, "OnGetAppListType", New ChannelEventArgs(ProcessId)).Result
+        End Function
+        Public Sub OnSetAppListType(ByVal ProcessId As Integer, ByVal ListType As AppListType)
+            Raise(SetAppListTypeEvent, "OnSetAppListType", New ChannelEventArgs(ProcessId, ListType))
         End Sub
         ''' <summary>
         ''' (0) the apps that name Extension, (1) the apps that open any file. A ProcessId of -1 asks

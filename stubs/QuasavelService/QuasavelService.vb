@@ -182,6 +182,12 @@ Public Class ServiceState
         AddHandler Service.GetAppListCategories, Sub(s, e) Serve("OnGetAppListCategories", e, Sub(a) a.Result = BuildCatalogue(0).Item2)
         AddHandler Service.UpdateAppListCategories, Sub(s, e) Serve("OnUpdateAppListCategories", e, AddressOf UpdateAppListCategories)
         AddHandler Service.UpdateAppCategories, Sub(s, e) Serve("OnUpdateAppCategories", e, AddressOf UpdateAppCategories)
+        AddHandler Service.GetAppListType, Sub(s, e) Serve("OnGetAppListType", e, Sub(a) a.Result = _ListType)
+        AddHandler Service.SetAppListType, Sub(s, e) Serve("OnSetAppListType", e, Sub(a)
+                                                                                 RequireDiskLogin()
+                                                                                 _ListType = a.Arguments(1)
+                                                                                 a.Result = _ListType
+                                                                             End Sub)
         AddHandler Service.GetOpenWithAppList, Sub(s, e) Serve("OnGetOpenWithAppList", e, AddressOf GetOpenWithAppList)
         AddHandler Service.GetAppOpenActionsWithExtensions, Sub(s, e) Serve("OnGetAppOpenActionsWithExtensions", e, AddressOf GetAppOpenActionsWithExtensions)
         AddHandler Service.GetAppFlowDatas, Sub(s, e) Serve("OnGetAppFlowDatas", e, AddressOf GetAppFlowDatas)
