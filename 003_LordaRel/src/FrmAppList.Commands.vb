@@ -48,21 +48,24 @@ Partial Public Class FrmAppList
     End Function
 
     ''' <summary>
-    ''' An item of the share menu: opens the site's share page for the app's page
-    ''' (ShareContextMenuStrip.Tag).
+    ''' An item of the share menu: opens the site's share page held in its Tag, set as the menu opens.
     ''' </summary>
     Private Function CreateShareItem(ByVal Share As Tuple(Of String, String, Bitmap)) As ToolStripItem
-        Return New ToolStripMenuItem(Share.Item1, Share.Item3, Sub(sender, e) Process.Start(GetShareUrl(Share, CType(ShareContextMenuStrip.Tag, App))))
+        Return New ToolStripMenuItem(Share.Item1, Share.Item3, Sub(sender, e) Process.Start(CStr(CType(sender, ToolStripItem).Tag))) With {.Name = Share.Item1}
     End Function
 
     ''' <summary>
-    ''' The share address of the app's page, https://apps.vendor.example/EnglishName/, as the shell
-    ''' extension shares a link: the page and the app's name URL-encoded into the format.
+    ''' Each share item's address for the app's page, https://apps.vendor.example/EnglishName/ of the
+    ''' app in ShareContextMenuStrip.Tag, as the shell extension shares a link: the page and the app's
+    ''' name URL-encoded into the item's format of _ShareList.
     ''' </summary>
-    Private Shared Function GetShareUrl(ByVal Share As Tuple(Of String, String, Bitmap), ByVal App As App) As String
+    Private Sub ShareContextMenuStrip_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ShareContextMenuStrip.Opening
+        Dim App = CType(ShareContextMenuStrip.Tag, App)
         Dim URL As String = String.Format("https://apps.vendor.example/{0}/", HttpUtility2.PathEncode(App.EnglishName))
-        Return String.Format(Share.Item2, System.Web.HttpUtility.UrlEncode(URL), System.Web.HttpUtility.UrlEncode(App.Name))
-    End Function
+        For i = 0 To _ShareList.Length - 1
+            ShareContextMenuStrip.Items(i).Tag = String.Format(_ShareList(i).Item2, System.Web.HttpUtility.UrlEncode(URL), System.Web.HttpUtility.UrlEncode(App.Name))
+        Next
+    End Sub
 
 #End Region
 
