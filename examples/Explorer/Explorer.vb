@@ -14,7 +14,7 @@ Imports System.Runtime.InteropServices.ComTypes
 Imports Microsoft.Win32
 Imports Quasavel.Win32
 
-Module Explorer
+Public Module Explorer
     Private ReadOnly _Pages As New List(Of PROPSHEETPAGE)
 
     <STAThread()>

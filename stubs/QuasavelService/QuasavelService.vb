@@ -417,8 +417,10 @@ Public Class ServiceState
     ''' </summary>
     Private Sub RemoveSharing(ByVal e As Channel.ChannelEventArgs)
         Dim Space As Folder = FindSpace(e.Arguments(2), e.Arguments(3))
-        Dim Matches As List(Of Sharing) = _Sharings.Where(Function(Item) SamePath(Item.Path, e.Arguments(0)) AndAlso SpaceOf(Item.Folder) Is Space).ToList
-        If Matches.Any(Function(Item) Item.Folder.Physical) Then Throw New InvalidOperationException("A sharing in a physical folder cannot be removed.")
+        ' Sharings in physical folders stay; asking to remove only such sharings is refused.
+        Dim InSpace As List(Of Sharing) = _Sharings.Where(Function(Item) SamePath(Item.Path, e.Arguments(0)) AndAlso SpaceOf(Item.Folder) Is Space).ToList
+        Dim Matches As List(Of Sharing) = InSpace.Where(Function(Item) Not Item.Folder.Physical).ToList
+        If Matches.Count = 0 AndAlso InSpace.Count > 0 Then Throw New InvalidOperationException("A sharing in a physical folder cannot be removed.")
         _Sharings.RemoveAll(AddressOf Matches.Contains)
         e.Result = Matches.Count
     End Sub

@@ -194,38 +194,9 @@ Public Class FrmAppListTests
 
 #Region "Views"
 
-    ''' <summary>
-    ''' The service stand-in as its own process at an endpoint of its own, signed in as demo.
-    ''' </summary>
-    Private Class StandIn
-        Implements IDisposable
-        Private ReadOnly _Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
-        Private ReadOnly _PortName As String = "QuasavelTests" & Guid.NewGuid.ToString("N")
-        Private ReadOnly _Process As Process
-
-        Public Sub New()
-            Dim Endpoint = String.Format("ipc://{0}/Channel", _PortName)
-            Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
-            Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), _Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-            Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
-            _Process = Process.Start(Info)
-            WaitFor(Function() Channel.GetChannel() IsNot Nothing)
-            Dim Service = Channel.GetChannel()
-            Service.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
-            Service.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Process.Kill()
-            _Process.WaitForExit()
-            Directory.Delete(_Root, True)
-            File.Delete(Path.Combine(Path.GetTempPath, _PortName))
-        End Sub
-    End Class
-
     <Fact>
     Public Sub BothViewsLoadFromTheServiceAndShowTypeSwitchesBetweenThem()
-        Using Service As New StandIn, Form As New FrmAppList()
+        Using Service As New StandIn(True), Form As New FrmAppList()
             Form.Show()
             ' The first paint looks at the account, which asks the service and loads the Customize view.
             WaitFor(Function() Field(Of ClassificationBase())(Form, "_ClassificationList") IsNot Nothing)

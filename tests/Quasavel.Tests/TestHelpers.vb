@@ -7,14 +7,18 @@ Imports Quasavel.IPCCore
 ''' </summary>
 Friend Class StandIn
     Implements IDisposable
+    ''' <summary>
+    ''' The folder of the tests and of the programs built beside them.
+    ''' </summary>
+    Public Shared ReadOnly Folder As String = Path.GetDirectoryName(GetType(StandIn).Assembly.Location)
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
     Private ReadOnly _Process As Process
     Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
 
-    Public Sub New()
+    Public Sub New(Optional ByVal SignedIn As Boolean = False)
         Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
         Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
-        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(Folder, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
         _Process = Process.Start(Info)
         Dim Waited As Stopwatch = Stopwatch.StartNew
@@ -22,6 +26,10 @@ Friend Class StandIn
             If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException("The service stand-in did not answer.")
             Thread.Sleep(100)
         End While
+        If Not SignedIn Then Return
+        Dim Service As Channel = Channel.GetChannel()
+        Service.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
+        Service.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -63,16 +71,6 @@ Friend Class ModalAnswer
     ''' </summary>
     Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult) As Boolean
         If Box.GetType.Name <> "MessageBoxForm" Then Return False
-        Box.DialogResult = Result
-        Return True
-    End Function
-
-    ''' <summary>
-    ''' Answers a message box (MsgBox returns Result once it closes), noting its text in Texts.
-    ''' </summary>
-    Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult, ByVal Texts As List(Of String)) As Boolean
-        If Box.GetType.Name <> "MessageBoxForm" Then Return False
-        Texts.Add(String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(Item) Item.Text)))
         Box.DialogResult = Result
         Return True
     End Function
