@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports Microsoft.VisualBasic.ApplicationServices
 Imports Quasavel.IPCCore
 
@@ -81,7 +80,7 @@ Namespace My
                 Using Options As New FrmSelectAppShortCutType
                     Options.ShowDialog()
                 End Using
-                If SelectInit.BrowserShareHelp Then Process.Start(ConfigurationManager.AppSettings("ShareHelpUrl"))
+                If SelectInit.BrowserShareHelp Then Process.Start(My.Settings.ShareHelpUrl)
             End Using
         End Sub
 
