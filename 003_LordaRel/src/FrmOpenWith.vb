@@ -17,9 +17,9 @@ Public Class FrmOpenWith
             If Command.Command.UseRunDll Then
                 ' rundll32 takes the quoted DLL path, a comma, then the entry parameter with no
                 ' space between them.
-                ProcessInfo = New ProcessStartInfo("%SystemRoot%\system32\rundll32.exe", String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Parameter))
+                ProcessInfo = New ProcessStartInfo("%SystemRoot%\system32\rundll32.exe", String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Command))
             Else
-                ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Parameter)
+                ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Command)
             End If
             ' A quoted "%1" is replaced first so it is not quoted twice; a bare %1 is then quoted
             ' as well. Both "%1" and %1 become "C:\a b.txt".
@@ -81,7 +81,7 @@ Public Class FrmOpenWith
     Public Sub New(ByVal FilePath As String)
         ' 設計工具需要此呼叫。
         InitializeComponent()
-        SetIcon(Me)
+        Me.SetIcon()
         ' 在 InitializeComponent() 呼叫之後加入任何初始設定。
         Me.Text = Resource.My.Resources.UI.OpenWith
 
@@ -150,7 +150,8 @@ Public Class FrmOpenWith
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
+            ' Without the service there is no virtual disk, so no drive letter marks Quasavel apps.
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Nothing, Cache)
         End If
     End Sub
 
