@@ -1,8 +1,9 @@
 ''' <summary>
-''' Message boxes captioned with the program's title, as the shell extension's [Module] does.
+''' Message boxes captioned with the program's title (this assembly's, so also when a test hosts it),
+''' as the shell extension's [Module] does.
 ''' </summary>
 Module [Module]
     Public Function MsgBox(ByVal Prompt As Object, Optional ByVal Buttons As MsgBoxStyle = MsgBoxStyle.OkOnly) As MsgBoxResult
-        Return Interaction.MsgBox(Prompt, Buttons, Extensions.GetAttribute(Of System.Reflection.AssemblyTitleAttribute)(System.Reflection.Assembly.GetEntryAssembly).Title)
+        Return Interaction.MsgBox(Prompt, Buttons, Extensions.GetAttribute(Of System.Reflection.AssemblyTitleAttribute)(System.Reflection.Assembly.GetExecutingAssembly).Title)
     End Function
 End Module

@@ -60,8 +60,9 @@ Public Class StartTests
     End Class
 
     ''' <summary>
-    ''' Runs the actions given for a form's type once for each form that shows, posted to the form so
-    ''' a dialog it opens does not block the timer.
+    ''' Runs the actions given for a form's type once for each form that shows on top (so not while
+    ''' a dialog its Load opened is still up), posted to the form so a dialog it opens does not block
+    ''' the timer.
     ''' </summary>
     Private Class Driver
         Implements IDisposable
@@ -71,12 +72,10 @@ Public Class StartTests
 
         Public Sub New()
             AddHandler _Timer.Tick, Sub()
-                                        For Each Frm As Form In Application.OpenForms.Cast(Of Form).ToArray
-                                            If Frm.Visible AndAlso _Seen.Add(Frm) Then
-                                                For Each Act As Action(Of Form) In _Actions
-                                                    Frm.BeginInvoke(Act, Frm)
-                                                Next
-                                            End If
+                                        Dim Frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Open) Open.Visible)
+                                        If Frm Is Nothing OrElse Not _Seen.Add(Frm) Then Return
+                                        For Each Act As Action(Of Form) In _Actions
+                                            Frm.BeginInvoke(Act, Frm)
                                         Next
                                     End Sub
             _Timer.Start()
