@@ -1,0 +1,90 @@
+Imports System.IO
+Imports System.Threading
+Imports Quasavel.IPCCore
+
+''' <summary>
+''' A running stand-in; it also points this process's Channel at it.
+''' </summary>
+Friend Class StandIn
+    Implements IDisposable
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
+    Private ReadOnly _Process As Process
+    Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
+        Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
+        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
+        _Process = Process.Start(Info)
+        Dim Waited As Stopwatch = Stopwatch.StartNew
+        While Channel.GetChannel() Is Nothing
+            If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException("The service stand-in did not answer.")
+            Thread.Sleep(100)
+        End While
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Process.Kill()
+        _Process.WaitForExit()
+        Directory.Delete(Root, True)
+        ' Under Mono the port is a socket file in the temp folder.
+        File.Delete(Path.Combine(Path.GetTempPath, _PortName))
+    End Sub
+End Class
+
+''' <summary>
+''' Answers the modal windows that a call opens: while it lives, each tick hands the newest open
+''' form not answered yet to Answer, which returns True once it has acted on it.
+''' </summary>
+Friend Class ModalAnswer
+    Implements IDisposable
+    Private WithEvents _Timer As New Windows.Forms.Timer With {.Interval = 300}
+    Private ReadOnly _Answer As Func(Of Form, Boolean)
+    Private ReadOnly _Seen As New HashSet(Of Form)
+
+    Public Sub New(ByVal Answer As Func(Of Form, Boolean))
+        _Answer = Answer
+        _Timer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' The answer runs after the tick, so a window it opens gets ticks of its own.
+    ''' </summary>
+    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
+        Dim Newest As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Open) Open.Visible AndAlso Not _Seen.Contains(Open))
+        If Newest Is Nothing Then Return
+        _Seen.Add(Newest)
+        Newest.BeginInvoke(Sub() If Not _Answer(Newest) Then _Seen.Remove(Newest))
+    End Sub
+
+    ''' <summary>
+    ''' Answers a message box: MsgBox returns Result once it closes.
+    ''' </summary>
+    Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult) As Boolean
+        If Box.GetType.Name <> "MessageBoxForm" Then Return False
+        Box.DialogResult = Result
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Answers a message box (MsgBox returns Result once it closes), noting its text in Texts.
+    ''' </summary>
+    Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult, ByVal Texts As List(Of String)) As Boolean
+        If Box.GetType.Name <> "MessageBoxForm" Then Return False
+        Texts.Add(String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(Item) Item.Text)))
+        Box.DialogResult = Result
+        Return True
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Timer.Dispose()
+    End Sub
+End Class
+
+Friend Module ControlSearch
+    <Runtime.CompilerServices.Extension()>
+    Public Function Find(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
+        Return DirectCast(Parent.Controls.Find(Name, True).Single, T)
+    End Function
+End Module
