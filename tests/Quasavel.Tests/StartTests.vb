@@ -17,94 +17,14 @@ Imports LordaRel.My
 Public Class StartTests
     Private Const Patience As Integer = 30000
 
-    ''' <summary>
-    ''' The stand-in; New points this process's Channel at its endpoint, Start starts it.
-    ''' </summary>
-    Private Class StandIn
-        Implements IDisposable
-        Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
-        Private ReadOnly _PortName As String = "QuasavelStart" & Guid.NewGuid.ToString("N")
-        Private ReadOnly _Rate As Integer
-        Private _Process As Process
-
-        Public Sub New(Optional ByVal Start As Boolean = True, Optional ByVal Rate As Integer = 1000000)
-            Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", String.Format("ipc://{0}/Channel", _PortName))
-            _Rate = Rate
-            If Start Then Me.Start()
-        End Sub
-
-        Public Sub Start()
-            _Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" {2}", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root, _Rate)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            _Process.BeginOutputReadLine()
-            Dim Waited As Stopwatch = Stopwatch.StartNew
-            While Channel.GetChannel() Is Nothing
-                If Waited.ElapsedMilliseconds > Patience Then Throw New TimeoutException("The service stand-in did not answer.")
-                Thread.Sleep(100)
-            End While
-        End Sub
-
-        Public Sub SignIn()
-            Dim Cn As Channel = Channel.GetChannel()
-            Cn.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
-            Cn.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If _Process IsNot Nothing Then
-                _Process.Kill()
-                _Process.WaitForExit()
-            End If
-            If Directory.Exists(Root) Then Directory.Delete(Root, True)
-            File.Delete(Path.Combine(Path.GetTempPath, _PortName))
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Runs the actions given for a form's type once for each form that shows on top (so not while
-    ''' a dialog its Load opened is still up), posted to the form so a dialog it opens does not block
-    ''' the timer.
-    ''' </summary>
-    Private Class Driver
-        Implements IDisposable
-        Private ReadOnly _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        Private ReadOnly _Seen As New HashSet(Of Form)
-        Private ReadOnly _Actions As New List(Of Action(Of Form))
-
-        Public Sub New()
-            AddHandler _Timer.Tick, Sub()
-                                        Dim Frm As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Open) Open.Visible)
-                                        If Frm Is Nothing OrElse Not _Seen.Add(Frm) Then Return
-                                        For Each Act As Action(Of Form) In _Actions
-                                            Frm.BeginInvoke(Act, Frm)
-                                        Next
-                                    End Sub
-            _Timer.Start()
-        End Sub
-
-        Public Function [When](Of T As Form)(ByVal Act As Action(Of T)) As Driver
-            _Actions.Add(Sub(Frm) If TypeOf Frm Is T Then Act(CType(Frm, T)))
-            Return Me
-        End Function
-
-        ''' <summary>
-        ''' Answers every message box with Result.
-        ''' </summary>
-        Public Function Answer(ByVal Result As DialogResult) As Driver
-            _Actions.Add(Sub(Frm) If Frm.GetType.Name = "MessageBoxForm" Then Frm.DialogResult = Result)
-            Return Me
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Timer.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Function Find(Of T As Control)(ByVal Frm As Form, ByVal Name As String) As T
-        Return CType(Frm.Controls.Find(Name, True).Single, T)
-    End Function
-
     Private Shared Sub Click(ByVal Frm As Form, ByVal Name As String)
-        Find(Of Button)(Frm, Name).PerformClick()
+        Frm.Find(Of Button)(Name).PerformClick()
+    End Sub
+
+    Private Shared Sub SignInService()
+        Dim Cn As Channel = Channel.GetChannel()
+        Cn.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
+        Cn.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
     End Sub
 
     ''' <summary>
@@ -131,9 +51,11 @@ Public Class StartTests
     <Fact>
     Public Sub StartWaitsForTheServiceThenShowsItsComponentUpdate()
         Dim Installed As ProgressBar() = Nothing
-        Using Service As New StandIn(False, 8000), Drive As New Driver
-            Drive.When(Of FrmWaitingConnection)(Sub(Frm) Service.Start()) _
-                 .When(Of FrmInstallComponents)(Sub(Frm) AddHandler Frm.FormClosed, Sub() Installed = {Find(Of ProgressBar)(Frm, "DownloadProgressBar"), Find(Of ProgressBar)(Frm, "InstallProgressBar")})
+        Using Service As New StandIn(False, 8000), Answer As New ModalAnswer(Function(Frm)
+                                                                                  If TypeOf Frm Is FrmWaitingConnection Then Service.Start()
+                                                                                  If TypeOf Frm Is FrmInstallComponents Then AddHandler Frm.FormClosed, Sub() Installed = {Frm.Find(Of ProgressBar)("DownloadProgressBar"), Frm.Find(Of ProgressBar)("InstallProgressBar")}
+                                                                                  Return True
+                                                                              End Function)
             Dim App As New MyApplication
 
             App.Connect()
@@ -156,20 +78,18 @@ Public Class StartTests
     <InlineData("InitRadioButton", True, True)>
     <InlineData("MoveRadioButton", True, False)>
     Public Sub FirstRunInitOfEachType(ByVal Choice As String, ByVal Initialized As Boolean, ByVal HelpOpened As Boolean)
-        Using Service As New StandIn, Drive As New Driver
+        Using Service As New StandIn, Answer As New ModalAnswer(Function(Frm)
+                                                                    If TypeOf Frm Is FrmSelectInitType Then Frm.Find(Of RadioButton)(Choice).Checked = True
+                                                                    If TypeOf Frm Is FrmSelectInitType OrElse TypeOf Frm Is FrmSelectAppShortCutType OrElse TypeOf Frm Is FrmInitSelectSpace Then Click(Frm, "OK_Button")
+                                                                    If TypeOf Frm Is FrmWebLogin Then SignIn(Frm)
+                                                                    ModalAnswer.MessageBox(Frm, DialogResult.Yes)
+                                                                    Return True
+                                                                End Function)
             Dim Opened As String = Path.Combine(Service.Root, "help-opened")
             Dim Browser As String = Path.Combine(Service.Root, "browser.sh")
             File.WriteAllText(Browser, "#!/bin/sh" & vbLf & "touch '" & Opened & "'" & vbLf)
             Process.Start("chmod", "+x " & Browser).WaitForExit()
             MySettings.Default("ShareHelpUrl") = Browser
-            Drive.When(Of FrmSelectInitType)(Sub(Frm)
-                                                 Find(Of RadioButton)(Frm, Choice).Checked = True
-                                                 Click(Frm, "OK_Button")
-                                             End Sub) _
-                 .When(Of FrmSelectAppShortCutType)(Sub(Frm) Click(Frm, "OK_Button")) _
-                 .When(Of FrmInitSelectSpace)(Sub(Frm) Click(Frm, "OK_Button")) _
-                 .When(Of FrmWebLogin)(AddressOf SignIn) _
-                 .Answer(DialogResult.Yes)
             Dim App As New MyApplication
             App.Connect()
 
@@ -184,7 +104,7 @@ Public Class StartTests
     <Fact>
     Public Sub EachArgumentOpensItsWindow()
         Using Service As New StandIn
-            Service.SignIn()
+            SignInService()
             Dim Document As String = Path.Combine(Service.Root, "notes.txt")
             File.WriteAllText(Document, "notes")
             For Each Start As Tuple(Of String(), Type) In {
@@ -205,19 +125,21 @@ Public Class StartTests
 
     <Fact>
     Public Sub ACacheDownloadIsAddedUpdatedAndRemoved()
-        Using Service As New StandIn(Rate:=3000), Drive As New Driver
-            Dim Cache As FrmVirtualDiskDownloadCache = Nothing
-            Drive.When(Of FrmVirtualDiskDownloadCache)(Sub(Frm) Cache = Frm)
+        Dim Cache As FrmVirtualDiskDownloadCache = Nothing
+        Using Service As New StandIn(Rate:=3000), Answer As New ModalAnswer(Function(Frm)
+                                                                                 If TypeOf Frm Is FrmVirtualDiskDownloadCache Then Cache = Frm
+                                                                                 Return True
+                                                                             End Function)
             Channel.GetChannel().OnCancelUpdate()
             PumpUntil(Function() Channel.GetChannel().OnGetComponentsUpdateStatus().Completed)
-            Service.SignIn()
+            SignInService()
             Dim App As New MyApplication
             Dim Positions As New HashSet(Of String)
 
             GetType(WindowsFormsApplicationBase).GetMethod("OnStartup", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(App, {New StartupEventArgs(New ObjectModel.ReadOnlyCollection(Of String)({}))})
             PumpUntil(Function()
                           If Cache IsNot Nothing Then
-                              Dim Row As ListViewItem = Find(Of ListView)(Cache, "AppsListView").Items("1")
+                              Dim Row As ListViewItem = Cache.Find(Of ListView)("AppsListView").Items("1")
                               If Row IsNot Nothing Then Positions.Add(Row.SubItems(1).Text)
                           End If
                           ' Hidden between two downloads too, so it waits for the seed's three apps.
@@ -226,7 +148,7 @@ Public Class StartTests
             App.DownloadTimer.Stop()
 
             Assert.True(Positions.Count >= 2, "The row's position was not updated.")
-            Assert.Empty(Find(Of ListView)(Cache, "AppsListView").Items)
+            Assert.Empty(Cache.Find(Of ListView)("AppsListView").Items)
         End Using
     End Sub
 

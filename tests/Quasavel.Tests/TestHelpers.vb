@@ -3,20 +3,28 @@ Imports System.Threading
 Imports Quasavel.IPCCore
 
 ''' <summary>
-''' A running stand-in; it also points this process's Channel at it.
+''' A running stand-in; it also points this process's Channel at it. With Start False it starts only
+''' when Start is called; Rate paces its component and cache copies (bytes per second).
 ''' </summary>
 Friend Class StandIn
     Implements IDisposable
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
-    Private ReadOnly _Process As Process
+    Private _Process As Process
     Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
+    Private ReadOnly _Rate As Integer
 
-    Public Sub New()
-        Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
-        Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
-        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
+    Public Sub New(Optional ByVal Start As Boolean = True, Optional ByVal Rate As Integer = 1000000)
+        Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", String.Format("ipc://{0}/Channel", _PortName))
+        _Rate = Rate
+        If Start Then Me.Start()
+    End Sub
+
+    Public Sub Start()
+        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" {2}", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuasavelService.exe"), Root, _Rate)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Environment.GetEnvironmentVariable("QUASAVEL_CHANNEL")
         _Process = Process.Start(Info)
+        ' Read, so a stand-in printing one line per call never fills the pipe and blocks.
+        _Process.BeginOutputReadLine()
         Dim Waited As Stopwatch = Stopwatch.StartNew
         While Channel.GetChannel() Is Nothing
             If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException("The service stand-in did not answer.")
@@ -25,6 +33,7 @@ Friend Class StandIn
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If _Process Is Nothing Then Return
         _Process.Kill()
         _Process.WaitForExit()
         Directory.Delete(Root, True)
