@@ -196,7 +196,8 @@ Public Class FrmAppListTests
 
     <Fact>
     Public Sub BothViewsLoadFromTheServiceAndShowTypeSwitchesBetweenThem()
-        Using Service As New StandIn(True), Form As New FrmAppList()
+        Using Service As New StandIn, Form As New FrmAppList()
+            Service.SignIn()
             Form.Show()
             ' The first paint looks at the account, which asks the service and loads the Customize view.
             WaitFor(Function() Field(Of ClassificationBase())(Form, "_ClassificationList") IsNot Nothing)

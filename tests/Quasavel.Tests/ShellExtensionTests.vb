@@ -77,7 +77,8 @@ Public Class ShellExtensionTests
 
     <Fact>
     Public Sub NewSharingNumbersRepeatedFolderNamesAndShares()
-        Using Service As New StandIn(True)
+        Using Service As New StandIn
+            Service.SignIn()
             Dim Report As String = Directory.CreateDirectory(Path.Combine(Service.Root, "Report")).FullName
             Dim Created As New List(Of String)
             Using New ModalAnswer(Function(Window)

@@ -3,7 +3,8 @@ Imports System.Threading
 Imports Quasavel.IPCCore
 
 ''' <summary>
-''' A running stand-in; it also points this process's Channel at it.
+''' A running stand-in; it also points this process's Channel at it. With Start False it starts only
+''' when Start is called; Rate paces its component and cache copies (bytes per second).
 ''' </summary>
 Friend Class StandIn
     Implements IDisposable
@@ -12,27 +13,40 @@ Friend Class StandIn
     ''' </summary>
     Public Shared ReadOnly Folder As String = Path.GetDirectoryName(GetType(StandIn).Assembly.Location)
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
-    Private ReadOnly _Process As Process
+    Private _Process As Process
     Private ReadOnly _PortName As String = String.Format("QuasavelTests{0}", Guid.NewGuid.ToString("N"))
+    Private ReadOnly _Rate As Integer
 
-    Public Sub New(Optional ByVal SignedIn As Boolean = False)
-        Dim Endpoint As String = String.Format("ipc://{0}/Channel", _PortName)
-        Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", Endpoint)
-        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" 1000000", Path.Combine(Folder, "QuasavelService.exe"), Root)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Endpoint
+    Public Sub New(Optional ByVal Start As Boolean = True, Optional ByVal Rate As Integer = 1000000)
+        Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", String.Format("ipc://{0}/Channel", _PortName))
+        _Rate = Rate
+        If Start Then Me.Start()
+    End Sub
+
+    Public Sub Start()
+        Dim Info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" {2}", Path.Combine(Folder, "QuasavelService.exe"), Root, _Rate)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Info.EnvironmentVariables("QUASAVEL_CHANNEL") = Environment.GetEnvironmentVariable("QUASAVEL_CHANNEL")
         _Process = Process.Start(Info)
+        ' Read, so a stand-in printing one line per call never fills the pipe and blocks.
+        _Process.BeginOutputReadLine()
         Dim Waited As Stopwatch = Stopwatch.StartNew
         While Channel.GetChannel() Is Nothing
             If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException("The service stand-in did not answer.")
             Thread.Sleep(100)
         End While
-        If Not SignedIn Then Return
+    End Sub
+
+    ''' <summary>
+    ''' Signs the virtual disk in as the seeded account, as the sign-in page and the options dialog do.
+    ''' </summary>
+    Public Sub SignIn()
         Dim Service As Channel = Channel.GetChannel()
         Service.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
         Service.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If _Process Is Nothing Then Return
         _Process.Kill()
         _Process.WaitForExit()
         Directory.Delete(Root, True)
@@ -71,6 +85,16 @@ Friend Class ModalAnswer
     ''' </summary>
     Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult) As Boolean
         If Box.GetType.Name <> "MessageBoxForm" Then Return False
+        Box.DialogResult = Result
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Answers a message box (MsgBox returns Result once it closes), noting its text in Texts.
+    ''' </summary>
+    Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult, ByVal Texts As List(Of String)) As Boolean
+        If Box.GetType.Name <> "MessageBoxForm" Then Return False
+        Texts.Add(String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(Item) Item.Text)))
         Box.DialogResult = Result
         Return True
     End Function
