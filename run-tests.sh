@@ -15,7 +15,7 @@ if [ -z "$DISPLAY" ]; then
 fi
 export MONO_REGISTRY_PATH="$(mktemp -d)"
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-mono "$RUNNER" "$OUT/Quasavel.Tests.dll" -noshadow -parallel none -appdomains denied | tee /tmp/xunit.out
+mono "$RUNNER" "$OUT/Quasavel.Tests.dll" -noshadow -parallel none | tee /tmp/xunit.out
 RC=${PIPESTATUS[0]}
 [ -n "$XVFB" ] && kill $XVFB
 LINE=$(grep -aE "Total: [0-9]+" /tmp/xunit.out | tail -1)

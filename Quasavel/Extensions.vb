@@ -8,9 +8,13 @@ Imports Microsoft.Win32
 ''' Extension methods the parts call on framework types.
 ''' </summary>
 Public Module Extensions
-    <Extension()>
+    ''' <summary>
+    ''' The assembly's attribute of type T. Without an assembly (GetEntryAssembly in a native host
+    ''' such as Explorer, which loads the shell extension) the calling assembly stands for it.
+    ''' </summary>
+    <Extension(), MethodImpl(MethodImplOptions.NoInlining)>
     Public Function GetAttribute(Of T As Attribute)(ByVal Assembly As Assembly) As T
-        Return CType(Attribute.GetCustomAttribute(Assembly, GetType(T)), T)
+        Return CType(Attribute.GetCustomAttribute(If(Assembly, System.Reflection.Assembly.GetCallingAssembly), GetType(T)), T)
     End Function
 
     ''' <summary>

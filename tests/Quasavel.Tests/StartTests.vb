@@ -118,6 +118,8 @@ Public Class StartTests
                     MainForm.Show()
                     Application.DoEvents()
                     Assert.True(MainForm.Visible)
+                    ' Open With fills its list from a thread of its own, which needs the window still there.
+                    If TypeOf MainForm Is FrmOpenWith Then PumpUntil(Function() Not MainForm.Find(Of ProgressBar)("ProgressBar").Visible)
                 End Using
             Next
         End Using
