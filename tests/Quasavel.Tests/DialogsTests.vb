@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
@@ -29,5 +30,65 @@ Public Class DialogsTests
         Bar.Value = -5
         Assert.Equal(0, Bar.Value)
         Assert.Equal(0, Thumb.Left)
+    End Sub
+
+    ''' <summary>
+    ''' Presses OK on a shown FrmSelectPath; a message box it opens is closed and its text returned.
+    ''' </summary>
+    Private Shared Function PressOK(ByVal Dialog As LordaRel.FrmSelectPath) As String
+        Dim Message As String = Nothing
+        Dim Closer As New Timer With {.Interval = 100}
+        AddHandler Closer.Tick, Sub()
+                                    For Each Open As Form In Application.OpenForms.Cast(Of Form).ToArray
+                                        If Open IsNot Dialog AndAlso Open.Visible Then
+                                            ' Mono's message box draws its text, kept in the field msgbox_text.
+                                            Message = CStr(Open.GetType.GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Open))
+                                            Open.Close()
+                                        End If
+                                    Next
+                                End Sub
+        Closer.Start()
+        Dialog.AcceptButton.PerformClick()
+        Closer.Stop()
+        Return Message
+    End Function
+
+    <Fact>
+    Public Sub FrmSelectPathClosesWithOKOnlyForAPathThatFitsItsMode()
+        Dim Folder As String = Path.Combine(Path.GetTempPath, "SelectPath" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Folder)
+        File.WriteAllText(Path.Combine(Folder, "a.txt"), "a")
+        Dim Cases = {
+            Tuple.Create(LordaRel.FrmSelectPath.SelectPathType.Folder, Path.Combine(Folder, "missing"), Folder),
+            Tuple.Create(LordaRel.FrmSelectPath.SelectPathType.SaveFile, Path.Combine(Folder, "missing", "b.txt"), Path.Combine(Folder, "b.txt")),
+            Tuple.Create(LordaRel.FrmSelectPath.SelectPathType.LoadFile, Path.Combine(Folder, "b.txt"), Path.Combine(Folder, "a.txt"))}
+        For Each Item In Cases
+            Using Dialog As New LordaRel.FrmSelectPath(Item.Item2, True, "Text|*.txt", Item.Item1)
+                Dim PathBox As TextBox = CType(Dialog.Controls.Find("PathTextBox", True).Single, TextBox)
+                Dialog.Show()
+                Application.DoEvents()
+
+                Dim Message As String = PressOK(Dialog)
+                Dim Expected As String = If(Item.Item1 = LordaRel.FrmSelectPath.SelectPathType.LoadFile, LordaRel.My.Resources.UI.FileNotExisted, LordaRel.My.Resources.UI.FolderNotExisted)
+                Assert.Equal(Expected, Message)
+                Assert.True(Dialog.Visible)
+                Assert.Equal(DialogResult.None, Dialog.DialogResult)
+
+                PathBox.Text = Item.Item3
+                Assert.Null(PressOK(Dialog))
+                Assert.Equal(DialogResult.OK, Dialog.DialogResult)
+                Assert.Equal(Item.Item3, Dialog.Path)
+            End Using
+        Next
+        Directory.Delete(Folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub FrmAppListRatingTakesTheClickedStarAsTheScore()
+        Using Dialog As New LordaRel.FrmAppListRating With {.Score = 2}
+            Dim Star As PictureBox = CType(Dialog.Controls.Find("StarPictureBox4", True).Single, PictureBox)
+            Star.GetType.GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Star, {EventArgs.Empty})
+            Assert.Equal(4, Dialog.Score)
+        End Using
     End Sub
 End Class
