@@ -39,11 +39,12 @@ Public Class FrmInputBox
     End Property
 
     ''' <summary>
-    ''' Text reads and writes the input box, not the window caption.
+    ''' Text reads and writes the input box, not the window caption. Mono's Form constructor reads
+    ''' Text for the caption before InitializeComponent has made the box: that read gets Nothing.
     ''' </summary>
     Public Overrides Property Text() As String
         Get
-            Return Me.TextBox.Text
+            Return Me.TextBox?.Text
         End Get
         Set(ByVal value As String)
             Me.TextBox.Text = value

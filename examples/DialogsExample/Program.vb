@@ -40,11 +40,15 @@ Module Program
                     Console.WriteLine("{0} Score={1} Description={2}", Show(Dialog), Dialog.Score, Dialog.Description)
                 End Using
             Case "scrollbar"
-                Dim Bar As New LordaRel.HScrollBar With {.Dock = DockStyle.Top, .MaximumValue = CInt(Value(1, "1000"))}
-                Bar.Value = CInt(Value(2, "0"))
+                Dim Bar As New LordaRel.HScrollBar With {.Dock = DockStyle.Top}
                 If Values.Count > 3 Then Bar.BarColor = Color.FromName(Values(3))
-                AddHandler Bar.ValueChange, Sub(sender, e) Console.WriteLine("ValueChange Value={0}", Bar.Value)
                 Using Host As Form = ControlForm(Bar)
+                    ' The thumb's scale follows the bar's width, so the values go in once it is laid out.
+                    AddHandler Host.Load, Sub()
+                                              Bar.MaximumValue = CInt(Value(1, "1000"))
+                                              Bar.Value = CInt(Value(2, "0"))
+                                              AddHandler Bar.ValueChange, Sub(sender, e) Console.WriteLine("ValueChange Value={0}", Bar.Value)
+                                          End Sub
                     Console.WriteLine("{0} Value={1} MaximumValue={2}", Show(Host), Bar.Value, Bar.MaximumValue)
                 End Using
             Case "separator"
