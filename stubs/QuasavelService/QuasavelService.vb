@@ -19,9 +19,10 @@ Imports ResultType = Quasavel.IPCCore.Channel.SetNewSharingEventArgs.ResultType
 
 Public Module Program
     Public Sub Main(ByVal Args As String())
-        Dim Root As String = If(Args.Length > 0, Args(0), Path.Combine(Path.GetTempPath, "QuasavelLive"))
+        Dim Root As String = If(Args.Length > 0, Args(0), Path.Combine(Path.GetTempPath, "QuasavelLiveService"))
         Dim Rate As Integer = If(Args.Length > 1, CInt(Args(1)), 4096)
         Dim Service As New ServiceState(AppDomain.CurrentDomain.BaseDirectory, Root, Rate)
+        Service.CountComponents()
         Service.Attach(Channel.Host())
         Console.WriteLine("Quasavel Live stand-in serving {0}; disk folder {1}", Channel.Endpoint, Service.DiskFolder)
         Call New Thread(AddressOf Service.InstallComponents) With {.IsBackground = True}.Start()
@@ -661,15 +662,20 @@ Public Class ServiceState
     End Function
 
     ''' <summary>
+    ''' The update's figures, set before the channel is served so that no caller sees an empty update.
+    ''' </summary>
+    Public Sub CountComponents()
+        Dim Components As XElement() = _Seed.Element("Components").Elements("Component").ToArray
+        _Status.AllComponentCount = Components.Length
+        _Status.DownloadSize = Components.Sum(Function(Component) New FileInfo(Path.Combine(_DataFolder, Component.@File)).Length)
+    End Sub
+
+    ''' <summary>
     ''' Downloads (copies) each component's file into the components folder, then installs it by
     ''' giving it its name; OnCancelUpdate stops it.
     ''' </summary>
     Public Sub InstallComponents()
         Dim Components As XElement() = _Seed.Element("Components").Elements("Component").ToArray
-        SyncLock _Lock
-            _Status.AllComponentCount = Components.Length
-            _Status.DownloadSize = Components.Sum(Function(Component) New FileInfo(Path.Combine(_DataFolder, Component.@File)).Length)
-        End SyncLock
         For Each Component As XElement In Components
             SyncLock _Lock
                 _Status.InstallingComponentName = Component.@Name

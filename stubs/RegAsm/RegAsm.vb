@@ -43,7 +43,7 @@ Public Module RegAsm
                 End If
             Next
         Catch ex As Exception
-            Console.Error.WriteLine("RegAsm : error : {0}", ex.Message)
+            Console.Error.WriteLine("RegAsm : error : {0}", ex.GetBaseException.Message)
             Return 100
         End Try
         If Not Silent Then Console.WriteLine(If(Unregister, "Types un-registered successfully", "Types registered successfully"))
