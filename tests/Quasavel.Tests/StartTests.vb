@@ -118,8 +118,9 @@ Public Class StartTests
                     MainForm.Show()
                     Application.DoEvents()
                     Assert.True(MainForm.Visible)
-                    ' Open With fills its list from a thread of its own, which needs the window still there.
+                    ' Open With and the app list load on threads of their own, which need the window still there.
                     If TypeOf MainForm Is FrmOpenWith Then PumpUntil(Function() Not MainForm.Find(Of ProgressBar)("ProgressBar").Visible)
+                    If TypeOf MainForm Is FrmAppList Then PumpUntil(Function() GetType(FrmAppList).GetField("_ClassificationList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(MainForm) IsNot Nothing)
                 End Using
             Next
         End Using
@@ -157,6 +158,8 @@ Public Class StartTests
     <Fact>
     Public Sub AnUnhandledExceptionIsSentToTheCollectionService()
         Dim Reports As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
+        ' Mono's configuration may hold an empty client section read while another test ran.
+        Configuration.ConfigurationManager.RefreshSection("system.serviceModel/client")
         Dim Address As Uri = New LordaRel.Web.CollectionExceptionSoapClient().Endpoint.Address.Uri
         Using Service As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1}/ ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ExceptionService.exe"), Address, Reports)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Try
