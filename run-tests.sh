@@ -10,15 +10,19 @@ stubs/native/build.sh "$OUT" || exit 1
 export WINDIR="$PWD/$OUT/Windows"
 mkdir -p "$WINDIR/Microsoft.NET/Framework/v4.0.30319" && cp "$OUT/RegAsm.exe" "$WINDIR/Microsoft.NET/Framework/v4.0.30319/"
 if [ -z "$DISPLAY" ]; then
-  Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 & XVFB=$!
-  export DISPLAY=:99; sleep 1
+  N=99; while [ -e /tmp/.X$N-lock ]; do N=$((N + 1)); done
+  Xvfb :$N -screen 0 1280x1024x24 >/dev/null 2>&1 & XVFB=$!
+  export DISPLAY=:$N; sleep 1
 fi
 export MONO_REGISTRY_PATH="$(mktemp -d)"
+# Tests start their own service stand-ins; none talks to a service already running here.
+export QUASAVEL_CHANNEL="ipc://QuasavelTests$$/Channel"
+LOG=$(mktemp)
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-mono "$RUNNER" "$OUT/Quasavel.Tests.dll" -noshadow -parallel none | tee /tmp/xunit.out
+timeout 1800 mono "$RUNNER" "$OUT/Quasavel.Tests.dll" -noshadow -parallel none | tee "$LOG"
 RC=${PIPESTATUS[0]}
 [ -n "$XVFB" ] && kill $XVFB
-LINE=$(grep -aE "Total: [0-9]+" /tmp/xunit.out | tail -1)
+LINE=$(grep -aE "Total: [0-9]+" "$LOG" | tail -1)
 TOTAL=$(echo "$LINE" | sed -E 's/.*Total: ([0-9]+).*/\1/'); FAILED=$(echo "$LINE" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
 ERRORS=$(echo "$LINE" | sed -E 's/.*Errors: ([0-9]+).*/\1/'); SKIPPED=$(echo "$LINE" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
 echo "$((TOTAL - FAILED - SKIPPED)) passed, $((FAILED + ERRORS)) failed"

@@ -63,7 +63,7 @@ Partial Public Class FrmAppList
         Dim App = CType(ShareContextMenuStrip.Tag, App)
         Dim URL As String = String.Format("https://apps.vendor.example/{0}/", HttpUtility2.PathEncode(App.EnglishName))
         For i = 0 To _ShareList.Length - 1
-            ShareContextMenuStrip.Items(i).Tag = String.Format(_ShareList(i).Item2, System.Web.HttpUtility.UrlEncode(URL), System.Web.HttpUtility.UrlEncode(App.Name))
+            ShareContextMenuStrip.Items(i).Tag = String.Format(_ShareList(i).Item2, Uri.EscapeDataString(URL), Uri.EscapeDataString(App.Name))
         Next
     End Sub
 

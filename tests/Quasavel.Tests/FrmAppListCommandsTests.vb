@@ -201,8 +201,8 @@ Public Class FrmAppListCommandsTests
             OpenAppMenu(Form, 1, "TextPad")
             Item(Form, "InfoShareStripMenuItem").PerformClick()
             Dim Share = Field(Of ContextMenuStrip)(Form, "ShareContextMenuStrip")
-            Assert.Equal("http://www.plurk.com/m?content=https%3a%2f%2fapps.vendor.example%2fTextPad%2f+(TextPad)&qualifier=shares", Share.Items("Plurk").Tag)
-            Assert.Equal("https://www.facebook.com/share.php?src=bm&u=https%3a%2f%2fapps.vendor.example%2fTextPad%2f&v=3", Share.Items("Facebook").Tag)
+            Assert.Equal("http://www.plurk.com/m?content=https%3A%2F%2Fapps.vendor.example%2FTextPad%2F+(TextPad)&qualifier=shares", Share.Items("Plurk").Tag)
+            Assert.Equal("https://www.facebook.com/share.php?src=bm&u=https%3A%2F%2Fapps.vendor.example%2FTextPad%2F&v=3", Share.Items("Facebook").Tag)
         End Using
     End Sub
 

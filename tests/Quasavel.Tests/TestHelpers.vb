@@ -71,10 +71,11 @@ Friend Class ModalAnswer
     End Sub
 
     ''' <summary>
-    ''' The answer runs after the tick, so a window it opens gets ticks of its own.
+    ''' Only this thread's windows count: others are left open by other tests. The answer runs
+    ''' after the tick, so a window it opens gets ticks of its own.
     ''' </summary>
     Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
-        Dim Newest As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Open) Open.Visible AndAlso Not _Seen.Contains(Open))
+        Dim Newest As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(Open) Not Open.InvokeRequired AndAlso Open.Visible AndAlso Not _Seen.Contains(Open))
         If Newest Is Nothing Then Return
         _Seen.Add(Newest)
         Newest.BeginInvoke(Sub() If Not _Answer(Newest) Then _Seen.Remove(Newest))
