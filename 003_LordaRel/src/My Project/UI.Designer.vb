@@ -521,7 +521,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to File:.
+        '''  Looks up a localized string similar to File: {0}.
         '''</summary>
         Friend ReadOnly Property OpenWithFileNameLabel() As String
             Get
