@@ -16,25 +16,6 @@ Public Class FrmAppListCommandsTests
 
 #Region "Helpers"
 
-    Private Shared Function Invoke(ByVal Form As FrmAppList, ByVal Name As String, ByVal ParamArray Arguments As Object()) As Object
-        Return GetType(FrmAppList).GetMethods(BindingFlags.Instance Or BindingFlags.NonPublic).First(Function(m) m.Name = Name AndAlso m.GetParameters().Length = Arguments.Length AndAlso m.GetParameters().Zip(Arguments, Function(p, a) a Is Nothing OrElse p.ParameterType.IsInstanceOfType(a)).All(Function(ok) ok)).Invoke(Form, Arguments)
-    End Function
-
-    Private Shared Function Field(Of T)(ByVal Form As FrmAppList, ByVal Name As String) As T
-        Dim Member = GetType(FrmAppList).GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic)
-        If Member Is Nothing Then Member = GetType(FrmAppList).GetField("_" & Name, BindingFlags.Instance Or BindingFlags.NonPublic)
-        Return CType(Member.GetValue(Form), T)
-    End Function
-
-    Private Shared Sub WaitFor(ByVal Done As Func(Of Boolean))
-        Dim Waited = Stopwatch.StartNew
-        While Not Done()
-            If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException()
-            Application.DoEvents()
-            Thread.Sleep(20)
-        End While
-    End Sub
-
     Private Shared Function List(ByVal Form As FrmAppList) As ClassificationBase()
         Return Field(Of ClassificationBase())(Form, "_ClassificationList")
     End Function

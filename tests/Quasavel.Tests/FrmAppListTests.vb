@@ -32,18 +32,6 @@ Public Class FrmAppListTests
 
 #Region "Helpers"
 
-    Private Shared Function Invoke(ByVal Form As FrmAppList, ByVal Name As String, ByVal ParamArray Arguments As Object()) As Object
-        Dim Method = GetType(FrmAppList).GetMethods(BindingFlags.Instance Or BindingFlags.NonPublic).First(Function(m) m.Name = Name AndAlso m.GetParameters().Length = Arguments.Length AndAlso (Arguments.Length = 0 OrElse Arguments(0) Is Nothing OrElse m.GetParameters()(0).ParameterType.IsInstanceOfType(Arguments(0))))
-        Return Method.Invoke(Form, Arguments)
-    End Function
-
-    Private Shared Function Field(Of T)(ByVal Form As FrmAppList, ByVal Name As String) As T
-        ' A WithEvents field is a property over a field of the same name with "_" in front.
-        Dim Member = GetType(FrmAppList).GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic)
-        If Member Is Nothing Then Member = GetType(FrmAppList).GetField("_" & Name, BindingFlags.Instance Or BindingFlags.NonPublic)
-        Return CType(Member.GetValue(Form), T)
-    End Function
-
     Private Shared Function NewApp(ByVal EnglishName As String) As App
         Return New App(New Channel.AppList With {.EnglishName = EnglishName, .Name = EnglishName, .DefaultExecutePath = "\" & EnglishName & ".exe"})
     End Function
@@ -97,17 +85,6 @@ Public Class FrmAppListTests
         Invoke(Form, Name, New MouseEventArgs(System.Windows.Forms.MouseButtons.Left, Clicks, Point.X, Point.Y, 0))
     End Sub
 
-    ''' <summary>
-    ''' Pumps the window's messages until Done holds, at most 30 seconds.
-    ''' </summary>
-    Private Shared Sub WaitFor(ByVal Done As Func(Of Boolean))
-        Dim Waited = Stopwatch.StartNew
-        While Not Done()
-            If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException()
-            Application.DoEvents()
-            Thread.Sleep(20)
-        End While
-    End Sub
 
 #End Region
 

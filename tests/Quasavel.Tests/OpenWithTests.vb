@@ -134,8 +134,10 @@ Friend Class ServiceDomain
 
     Public Class Host
         Inherits MarshalByRefObject
+        Private Service As Channel
+
         Public Sub Start(ByVal Answers As ServiceAnswers)
-            Dim Service As Channel = Channel.Host()
+            Service = Channel.Host()
             AddHandler Service.GetVirtualDiskDriveLetter, Sub(sender, e) e.Result = Answers.DriveLetter
             AddHandler Service.GetVirtualDiskAccount, Sub(sender, e) e.Result = Answers.Account
             AddHandler Service.GetOpenWithAppList, Sub(sender, e)
@@ -145,15 +147,27 @@ Friend Class ServiceDomain
             AddHandler Service.GetAppOpenActionsWithExtensions, Sub(sender, e) e.Result = Answers.OpenActions
             AddHandler Service.GetAppFlowDatas, Sub(sender, e) e.Result = Answers.FlowDatas
         End Sub
+
+        ''' <summary>
+        ''' Stops serving, so that a proxy still held elsewhere fails instead of reaching it.
+        ''' </summary>
+        Public Sub [Stop]()
+            Runtime.Remoting.RemotingServices.Disconnect(Service)
+            For Each Registered In Runtime.Remoting.Channels.ChannelServices.RegisteredChannels
+                Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(Registered)
+            Next
+        End Sub
     End Class
 
     Private ReadOnly _Domain As AppDomain
+    Private ReadOnly _Host As Host
     Private ReadOnly _PortName As String = "QuasavelTests" & Guid.NewGuid.ToString("N")
 
     Public Sub New(ByVal Answers As ServiceAnswers)
         Environment.SetEnvironmentVariable("QUASAVEL_CHANNEL", String.Format("ipc://{0}/Channel", _PortName))
         _Domain = AppDomain.CreateDomain(_PortName, Nothing, AppDomain.CurrentDomain.SetupInformation)
-        CType(_Domain.CreateInstanceAndUnwrap(GetType(Host).Assembly.FullName, GetType(Host).FullName), Host).Start(Answers)
+        _Host = CType(_Domain.CreateInstanceAndUnwrap(GetType(Host).Assembly.FullName, GetType(Host).FullName), Host)
+        _Host.Start(Answers)
     End Sub
 
     ''' <summary>
@@ -174,6 +188,7 @@ Friend Class ServiceDomain
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        _Host.Stop()
         AppDomain.Unload(_Domain)
         ' Under Mono the port is a socket file in the temp folder.
         File.Delete(Path.Combine(Path.GetTempPath, _PortName))

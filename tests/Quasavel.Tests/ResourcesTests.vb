@@ -7,10 +7,6 @@ Imports LordaRel
 ''' created, and the windows open under Xvfb (run-tests.sh sets DISPLAY).
 ''' </summary>
 Public Class ResourcesTests
-    Private Shared Function Find(Of T As Control)(ByVal Form As Form, ByVal Name As String) As T
-        Return CType(Form.Controls.Find(Name, True)(0), T)
-    End Function
-
     <Fact>
     Public Sub DialogsShowResourceTextsAndImages()
         Using Organize As New FrmAppListOrganizeCategories, InitType As New FrmSelectInitType, Editor As New FrmAppListCategoryEditor

@@ -80,6 +80,9 @@ Public Class ShellExtensionTests
         Using Service As New StandIn
             Service.SignIn()
             Dim Report As String = Directory.CreateDirectory(Path.Combine(Service.Root, "Report")).FullName
+            ' Signed in, the machine counts as initialized, so the menu opens the dialog and does
+            ' not start the user interface.
+            Assert.True(ChannelHelper.IsInitialized)
             Dim Created As New List(Of String)
             Using New ModalAnswer(Function(Window)
                                       If TypeOf Window IsNot FrmNewSharing Then Return False

@@ -15,16 +15,8 @@ Imports LordaRel.My
 ''' answered from a timer on the test's thread, as a user would.
 ''' </summary>
 Public Class StartTests
-    Private Const Patience As Integer = 30000
-
     Private Shared Sub Click(ByVal Frm As Form, ByVal Name As String)
         Frm.Find(Of Button)(Name).PerformClick()
-    End Sub
-
-    Private Shared Sub SignInService()
-        Dim Cn As Channel = Channel.GetChannel()
-        Cn.OnUILogin(Process.GetCurrentProcess.Id, System.Text.Encoding.UTF8.GetBytes("demo:demo-password"))
-        Cn.OnVirtualDiskLogin(Process.GetCurrentProcess.Id, False, Channel.AppListType.ServerList)
     End Sub
 
     ''' <summary>
@@ -37,15 +29,6 @@ Public Class StartTests
             RSA.ImportParameters(SerializationHelper.Deserialize(Convert.HexStringToByteArray(LoginUrl.Substring(LoginUrl.LastIndexOf("%3d") + 3))))
             Login.SetAuthorize(Convert.ByteArrayToHexString(RSA.Encrypt(System.Text.Encoding.UTF8.GetBytes("demo:demo-password"), True)))
         End Using
-    End Sub
-
-    Private Shared Sub PumpUntil(ByVal Done As Func(Of Boolean))
-        Dim Waited As Stopwatch = Stopwatch.StartNew
-        Do Until Done()
-            If Waited.ElapsedMilliseconds > Patience Then Throw New TimeoutException()
-            Application.DoEvents()
-            Thread.Sleep(20)
-        Loop
     End Sub
 
     <Fact>
@@ -104,7 +87,7 @@ Public Class StartTests
     <Fact>
     Public Sub EachArgumentOpensItsWindow()
         Using Service As New StandIn
-            SignInService()
+            Service.SignIn()
             Dim Document As String = Path.Combine(Service.Root, "notes.txt")
             File.WriteAllText(Document, "notes")
             For Each Start As Tuple(Of String(), Type) In {
@@ -119,8 +102,8 @@ Public Class StartTests
                     Application.DoEvents()
                     Assert.True(MainForm.Visible)
                     ' Open With and the app list load on threads of their own, which need the window still there.
-                    If TypeOf MainForm Is FrmOpenWith Then PumpUntil(Function() Not MainForm.Find(Of ProgressBar)("ProgressBar").Visible)
-                    If TypeOf MainForm Is FrmAppList Then PumpUntil(Function() GetType(FrmAppList).GetField("_ClassificationList", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(MainForm) IsNot Nothing)
+                    If TypeOf MainForm Is FrmOpenWith Then WaitFor(Function() Not MainForm.Find(Of ProgressBar)("ProgressBar").Visible)
+                    If TypeOf MainForm Is FrmAppList Then WaitFor(Function() Field(Of Object)(MainForm, "_ClassificationList") IsNot Nothing)
                 End Using
             Next
         End Using
@@ -134,13 +117,13 @@ Public Class StartTests
                                                                                  Return True
                                                                              End Function)
             Channel.GetChannel().OnCancelUpdate()
-            PumpUntil(Function() Channel.GetChannel().OnGetComponentsUpdateStatus().Completed)
-            SignInService()
+            WaitFor(Function() Channel.GetChannel().OnGetComponentsUpdateStatus().Completed)
+            Service.SignIn()
             Dim App As New MyApplication
             Dim Positions As New HashSet(Of String)
 
             GetType(WindowsFormsApplicationBase).GetMethod("OnStartup", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(App, {New StartupEventArgs(New ObjectModel.ReadOnlyCollection(Of String)({}))})
-            PumpUntil(Function()
+            WaitFor(Function()
                           If Cache IsNot Nothing Then
                               Dim Row As ListViewItem = Cache.Find(Of ListView)("AppsListView").Items("1")
                               If Row IsNot Nothing Then Positions.Add(Row.SubItems(1).Text)

@@ -105,9 +105,39 @@ Friend Class ModalAnswer
     End Sub
 End Class
 
-Friend Module ControlSearch
+''' <summary>
+''' Reaching into a window as its own code does: controls by name, members by reflection.
+''' </summary>
+Friend Module FormAccess
     <Runtime.CompilerServices.Extension()>
     Public Function Find(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
         Return DirectCast(Parent.Controls.Find(Name, True).Single, T)
     End Function
+
+    ''' <summary>
+    ''' Calls the form's non-public method of that name whose parameters take the arguments.
+    ''' </summary>
+    Public Function Invoke(ByVal Form As Form, ByVal Name As String, ByVal ParamArray Arguments As Object()) As Object
+        Return Form.GetType.GetMethods(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).First(Function(m) m.Name = Name AndAlso m.GetParameters().Length = Arguments.Length AndAlso m.GetParameters().Zip(Arguments, Function(p, a) a Is Nothing OrElse p.ParameterType.IsInstanceOfType(a)).All(Function(ok) ok)).Invoke(Form, Arguments)
+    End Function
+
+    ''' <summary>
+    ''' The form's non-public field; a WithEvents field is a property over "_" and its name.
+    ''' </summary>
+    Public Function Field(Of T)(ByVal Form As Form, ByVal Name As String) As T
+        Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Return CType(If(Form.GetType.GetField(Name, Flags), Form.GetType.GetField("_" & Name, Flags)).GetValue(Form), T)
+    End Function
+
+    ''' <summary>
+    ''' Pumps the thread's messages until Done holds, at most 30 seconds.
+    ''' </summary>
+    Public Sub WaitFor(ByVal Done As Func(Of Boolean))
+        Dim Waited As Stopwatch = Stopwatch.StartNew
+        While Not Done()
+            If Waited.Elapsed.TotalSeconds > 30 Then Throw New TimeoutException()
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
 End Module
