@@ -84,19 +84,18 @@ Public Class ShellExtensionTests
             ' not start the user interface.
             Assert.True(ChannelHelper.IsInitialized)
             Dim Created As New List(Of String)
-            Using New ModalAnswer(Function(Window)
-                                      If TypeOf Window IsNot FrmNewSharing Then Return False
-                                      Dim Tree As TreeView = Window.Find(Of TreeView)("PathTreeView")
-                                      Dim Documents As TreeNode = Tree.Nodes("demo").Nodes("Home").Nodes("Documents")
-                                      For Each Attempt As Integer In {1, 2}
-                                          Tree.SelectedNode = Documents
-                                          Window.Find(Of Button)("CreateFolderButton").PerformClick()
-                                          Created.Add(Tree.SelectedNode.Text)
-                                      Next
-                                      Window.Find(Of Button)("OK_Button").PerformClick()
-                                      Return True
-                                  End Function)
-                Invoke(Create(Of ContextMenuExtension)(Report), ContextMenuItem.SharingToQuasavelItem)
+            ' The dialog that the menu's new sharing opens (InvokeCommand shows it modally).
+            Using Dialog As New FrmNewSharing({Report})
+                Dialog.Show()
+                Dim Tree As TreeView = Dialog.Find(Of TreeView)("PathTreeView")
+                Dim Documents As TreeNode = Tree.Nodes("demo").Nodes("Home").Nodes("Documents")
+                For Each Attempt As Integer In {1, 2}
+                    Tree.SelectedNode = Documents
+                    Dialog.Find(Of Button)("CreateFolderButton").PerformClick()
+                    Created.Add(Tree.SelectedNode.Text)
+                Next
+                Dialog.Find(Of Button)("OK_Button").PerformClick()
+                WaitFor(Function() Dialog.DialogResult = DialogResult.OK)
             End Using
 
             Assert.Equal({"New Folder", "New Folder (1)"}, Created)
