@@ -493,12 +493,7 @@ Partial Public Class FrmAppList
         If ipcChannel Is Nothing Then Return
         _LoginAccount = ipcChannel.OnGetVirtualDiskAccount(Process.GetCurrentProcess().Id)
         _VirtualDiskLetter = ipcChannel.OnGetVirtualDiskDriveLetter()
-        Select Case ShowType
-            Case ShowTypes.Customize
-                GetCustomizeAppList()
-            Case ShowTypes.All
-                GetSystemAppList()
-        End Select
+        ReloadAppList()
         If IsHandleCreated Then BeginInvoke(New Action(Sub() Invalidate()))
     End Sub
 
