@@ -34,7 +34,11 @@ Public Class OverlayIconExtension
     End Function
 
     Function IsMemberOf(ByVal pwszPath As String, ByVal dwAttrib As Integer) As HRESULT Implements IShellOverlayIdentifier.IsMemberOf
-        ' S_FALSE for every path, so this handler never draws its overlay on any item.
+        ' Shared paths get the overlay; without the service none does, as Explorer must get no exception.
+        Try
+            If ChannelHelper.CheckPathAllSharing(pwszPath) Then Return HRESULT.S_OK
+        Catch ex As Exception
+        End Try
         Return HRESULT.S_FALSE
     End Function
 

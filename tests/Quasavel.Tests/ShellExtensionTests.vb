@@ -124,6 +124,17 @@ Public Class ShellExtensionTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub OverlayMarksSharedPathsOnly()
+        Dim Overlay As New OverlayIconExtension, Pictures As String
+        Using Service As New StandIn
+            Pictures = Directory.CreateDirectory(Path.Combine(Service.Root, "Pictures")).FullName
+            Assert.Equal(HRESULT.S_OK, Overlay.IsMemberOf(Pictures, 0))
+            Assert.Equal(HRESULT.S_FALSE, Overlay.IsMemberOf(Service.Root, 0))
+        End Using
+        Assert.Equal(HRESULT.S_FALSE, Overlay.IsMemberOf(Pictures, 0))
+    End Sub
+
     ''' <summary>
     ''' The values are those the service installer writes after installing into C:\Q (its
     ''' OnAfterInstall cannot run here: Mono has no ServiceController).
@@ -140,7 +151,6 @@ Public Class ShellExtensionTests
         Assert.Equal(ISIOI.ISIOI_ICONFILE Or ISIOI.ISIOI_ICONINDEX, Flags)
         Assert.Equal(HRESULT.S_OK, Overlay.GetPriority(Priority))
         Assert.Equal(0, Priority)
-        Assert.Equal(HRESULT.S_FALSE, Overlay.IsMemberOf(IconFile.ToString, 0))
         Assert.Equal("C:\Q\", Global.Quasavel.Shell.Environment.RegistryInfo(Global.Quasavel.Shell.Environment.RegistryInfoType.InstallPath))
     End Sub
 End Class
