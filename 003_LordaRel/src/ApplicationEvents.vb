@@ -90,13 +90,12 @@ Namespace My
 
         ''' <summary>
         ''' None: FrmAppList; Setting (the shell extension's Options): the options dialog;
-        ''' OpenWith file; SetAssociations app name; AppFlowData.
+        ''' OpenWith file; AppFlowData.
         ''' </summary>
         Friend Shared Function CreateMainForm(ByVal Args As IList(Of String)) As Form
             Select Case If(Args.Count = 0, String.Empty, Args(0))
                 Case "Setting" : Return New FrmSelectAppShortCutType
                 Case "OpenWith" : Return New FrmOpenWith(Args(1))
-                Case "SetAssociations" : Return New FrmSetAssociations(Args(1))
                 Case "AppFlowData" : Return New FrmAppFlowData
                 Case Else : Return New FrmAppList
             End Select

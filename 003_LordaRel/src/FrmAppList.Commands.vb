@@ -103,7 +103,7 @@ Partial Public Class FrmAppList
 
     Private Sub InfoSetAssociationsStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles InfoSetAssociationsStripMenuItem.Click
         Using frmAssociations As New FrmSetAssociations(CType(AppContextMenuStrip.Tag, App).EnglishName)
-            frmAssociations.ShowDialog(Me)
+            If frmAssociations.ExtensionsCount > 0 Then frmAssociations.ShowDialog(Me)
         End Using
     End Sub
 

@@ -377,6 +377,8 @@ Partial Public Class FrmAppList
     End Sub
 
     Private Sub AppListScrollDownMouseDown(e As MouseEventArgs)
+        If _ClassificationList Is Nothing Then Exit Sub
+        AppListScrollValue += 100
         Invalidate(GetAppListPosition())
     End Sub
 
@@ -391,10 +393,10 @@ Partial Public Class FrmAppList
             ' Rectangle, which equals Rectangle.Empty.
             Select Case ShowType
                 Case ShowTypes.Customize
-                    ' Delete is offered only in Customize view and only for a classification
-                    ' other than index 0. That is the active classification when nothing is
+                    ' Delete is offered only in Customize view and only for a CustomizeCategory
+                    ' (not Recently used or All). That is the active classification when nothing is
                     ' hovered, otherwise the hovered one. Rectangle.Empty hides the button.
-                    If ((MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing) AndAlso _ActiveClassificationIndex <> 0) OrElse (MouseOnClassificationIndex <> -1 AndAlso MouseOnApp IsNot Nothing AndAlso MouseOnClassificationIndex <> 0) Then
+                    If TypeOf _ClassificationList(If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, _ActiveClassificationIndex, MouseOnClassificationIndex)) Is CustomizeCategory Then
                         Dim rectCommandBar As Rectangle = GetCommandBarPosition()
                         Return New Rectangle(rectCommandBar.Left + 50 + 320, rectCommandBar.Y, 80, rectCommandBar.Height)
                     End If
@@ -442,8 +444,8 @@ Partial Public Class FrmAppList
             If currentApp IsNot Nothing Then
                 _ClassificationList(_ActiveClassificationIndex).RemoveApps(currentApp)
                 ' CType throws InvalidCastException if the active classification is not a
-                ' CustomizeCategory. The button is only offered in Customize view away from
-                ' index 0.
+                ' CustomizeCategory. The button is only offered in Customize view on a
+                ' CustomizeCategory.
                 currentApp.CustomizeCategories.Remove(CType(_ClassificationList(_ActiveClassificationIndex), CustomizeCategory))
                 Dim channel As Quasavel.IPCCore.Channel = Quasavel.IPCCore.Channel.GetChannel()
                 ' The channel receives this process id, the EnglishName and the full list of

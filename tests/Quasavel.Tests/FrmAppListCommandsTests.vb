@@ -95,10 +95,20 @@ Public Class FrmAppListCommandsTests
     <Fact>
     Public Sub DeleteIsOfferedInTheUsersCategoriesAndTakesTheAppOutOfThatOne()
         Using Service As New StandIn, Form = OpenWindow(), Answer As New ModalAnswer(Function(Box) ModalAnswer.MessageBox(Box, Windows.Forms.DialogResult.Yes))
-            OpenAppMenu(Form, 1, "TextPad")
-            Assert.False(Item(Form, "CommandDeleteStripMenuItem").Visible)
+            ' Run, TextPad is in Recently used (0) too; there and in All (1) neither menu nor command bar offers Delete.
+            Dim All = OpenAppMenu(Form, 1, "TextPad")
+            Item(Form, "InfoRunAsExecuteStripMenuItem").PerformClick()
+            For Each Index In {0, 1}
+                OpenAppMenu(Form, Index, "TextPad")
+                Assert.False(Item(Form, "CommandDeleteStripMenuItem").Visible)
+                Assert.Equal(Rectangle.Empty, Invoke(Form, "GetCommandDeleteButtonPosition"))
+            Next
             Dim Pad = OpenAppMenu(Form, 2, "TextPad")
             Assert.True(Item(Form, "CommandDeleteStripMenuItem").Visible)
+            Assert.NotEqual(Rectangle.Empty, Invoke(Form, "GetCommandDeleteButtonPosition"))
+            ' The hovered classification counts, while the pointer is on an app.
+            Invoke(Form, "SetMouseOnApp", All, 1)
+            Assert.Equal(Rectangle.Empty, Invoke(Form, "GetCommandDeleteButtonPosition"))
             Item(Form, "CommandDeleteStripMenuItem").PerformClick()
             Assert.Empty(List(Form)(2).Apps)
             Assert.Equal({"Work"}, Pad.CustomizeCategories.Select(Function(c) c.LocalName))

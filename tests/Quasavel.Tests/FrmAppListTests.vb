@@ -249,6 +249,9 @@ Public Class FrmAppListTests
             ' A row above the view is scrolled to its top.
             Invoke(Form, "AppListScrollBarShowRow", 0, 0)
             Assert.Equal(50, Form.AppListScrollValue)
+            ' The down arrow moves the list 100 down, as the up arrow moves it up.
+            Mouse(Form, "AppListScrollDownMouseDown", Point.Empty)
+            Assert.Equal(150, Form.AppListScrollValue)
             ' The pointer finds the app under it after scrolling.
             Dim rectApp = GetAppPosition(Form, Field(Of ClassificationBase())(Form, "_ClassificationList")(0).Apps(5), 0)
             Assert.Equal("A6", CType(Invoke(Form, "GetAppByPoint", Center(rectApp), -1, -1, -1), App).EnglishName)

@@ -94,7 +94,6 @@ Public Class StartTests
                     Tuple.Create(New String() {}, GetType(FrmAppList)),
                     Tuple.Create({"Setting"}, GetType(FrmSelectAppShortCutType)),
                     Tuple.Create({"OpenWith", Document}, GetType(FrmOpenWith)),
-                    Tuple.Create({"SetAssociations", "TextPad"}, GetType(FrmSetAssociations)),
                     Tuple.Create({"AppFlowData"}, GetType(FrmAppFlowData))}
                 Using MainForm As Form = MyApplication.CreateMainForm(Start.Item1)
                     Assert.IsType(Start.Item2, MainForm)
