@@ -95,7 +95,7 @@ Public Class FrmAppListCommandsTests
     <Fact>
     Public Sub DeleteIsOfferedInTheUsersCategoriesAndTakesTheAppOutOfThatOne()
         Using Service As New StandIn, Form = OpenWindow(), Answer As New ModalAnswer(Function(Box) ModalAnswer.MessageBox(Box, Windows.Forms.DialogResult.Yes))
-            ' Run, TextPad is in Recently used (0) too; there and in All (1) neither menu nor command bar offers Delete.
+            ' Once run, TextPad is in Recently used (0) too; there and in All (1) neither menu nor command bar offers Delete.
             Dim All = OpenAppMenu(Form, 1, "TextPad")
             Item(Form, "InfoRunAsExecuteStripMenuItem").PerformClick()
             For Each Index In {0, 1}
