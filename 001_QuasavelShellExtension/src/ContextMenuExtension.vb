@@ -36,6 +36,11 @@ Public Class ContextMenuExtension
     ''' Shared, so it holds the last menu handle across all instances.
     ''' </summary>
     Private Shared _LastHMenu As IntPtr
+    ''' <summary>
+    ''' The HBITMAPs that QueryContextMenu gave its menus. A menu does not own its bitmaps, so they
+    ''' are deleted when this instance is finalized, once the shell has released it.
+    ''' </summary>
+    Private ReadOnly _HBitmaps As New List(Of IntPtr)
 
 
     Sub GetCommandString(idcmd As UInteger, uflags As GCS, reserved As UInteger, commandstring As IntPtr, cchMax As Integer) Implements IContextMenu.GetCommandString
@@ -211,10 +216,11 @@ Public Class ContextMenuExtension
                         Dim Bitmaps As Object = bmp.GetHbitmap
                         Dim Bitamps1 As Object = CheckBmp.GetHbitmap
                         Dim Bitmaps2 As Object = SettingBmp.GetHbitmap
+                        _HBitmaps.AddRange(New IntPtr() {Bitmaps, Bitamps1, Bitmaps2})
 
                         Dim hSubMenu As HMenu = CreatePopupMenu()
 
-                        User32.InsertMenu(parentMenu, iMenu, MF.SEPARATOR, New IntPtr(idCmdFirst), Nothing)
+                        User32.InsertMenu(parentMenu, iMenu, MF.SEPARATOR Or MF.BYPOSITION, New IntPtr(idCmdFirst), Nothing)
 
                         Dim SubMenuItemInfo As New MENUITEMINFO
                         SubMenuItemInfo.cbSize = CUInt(Marshal.SizeOf(SubMenuItemInfo))
@@ -256,7 +262,7 @@ Public Class ContextMenuExtension
                         ' submenu at iMenu + 1, closing separator at iMenu + 2.
                         User32.InsertMenuItem(parentMenu, iMenu + 1, MF.BYPOSITION, mii)
 
-                        User32.InsertMenu(parentMenu, iMenu + 2, MF.SEPARATOR, New IntPtr(idCmdFirst), Nothing)
+                        User32.InsertMenu(parentMenu, iMenu + 2, MF.SEPARATOR Or MF.BYPOSITION, New IntPtr(idCmdFirst), Nothing)
 
                         ' This tells the shell how many command ids, counted from idCmdFirst,
                         ' the handler claims. It must stay above every ContextMenuItem offset
@@ -273,8 +279,7 @@ Public Class ContextMenuExtension
     End Function
 
     ''' <summary>
-    ''' Called during COM registration. Any failure is swallowed, so registration can finish
-    ''' with some keys missing.
+    ''' Called during COM registration. A failure is thrown on, so RegAsm reports it.
     ''' </summary>
     <ComRegisterFunction()>
     Private Shared Sub RegisterServer(str1 As String)
@@ -301,7 +306,7 @@ Public Class ContextMenuExtension
             End If
 
             Try
-                If My.Computer.Registry.GetValue(String.Format("HKEY_CLASSES_ROOT\*\shellex\ContextMenuHandlers\{0}", KeyName), "", Nothing) IsNot Nothing Then
+                If My.Computer.Registry.GetValue("HKEY_CLASSES_ROOT\*\shellex\ContextMenuHandlers\Quasavel Shell Remove Sharing Extention", "", Nothing) IsNot Nothing Then
                     RemoveKey("Quasavel Shell Remove Sharing Extention")
                 End If
             Catch ex As Exception
@@ -318,7 +323,7 @@ Public Class ContextMenuExtension
             My.Computer.Registry.SetValue(String.Format("HKEY_CLASSES_ROOT\Drive\shellex\ContextMenuHandlers\{0}", KeyName), "", shellExKeyGuid)
             My.Computer.Registry.SetValue(String.Format("HKEY_CLASSES_ROOT\Folder\shellex\ContextMenuHandlers\{0}", KeyName), "", shellExKeyGuid)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -446,6 +451,13 @@ Public Class ContextMenuExtension
                 g.DrawImage(_Settings16Image, 0, 0, 16, 16)
             End SyncLock
         End Using
+    End Sub
+
+    Protected Overrides Sub Finalize()
+        For Each HBitmap As IntPtr In _HBitmaps
+            GDI32.DeleteObject(HBitmap)
+        Next
+        MyBase.Finalize()
     End Sub
 
 End Class

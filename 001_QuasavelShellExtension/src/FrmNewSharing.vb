@@ -56,11 +56,13 @@ Public Class FrmNewSharing
         _FrmProgressBar.Text = ShellExtension.CreatingShare
         _FrmProgressBar.ProgressBarStyle = ProgressBarStyle.Marquee
         _FrmProgressBar.Description = ShellExtension.CreatingShare
-        CreateBackgroundWorker.RunWorkerAsync(Info)
+        ' The worker gets the selected folder's id with the names, as it must not read the tree.
+        CreateBackgroundWorker.RunWorkerAsync(New Object() {PathTreeView.SelectedNode.Tag, Info.UserName, Info.SpaceName})
         ' ShowDialog blocks this handler until the RunWorkerCompleted handler closes the progress
         ' window; the worker is started first so that completion can arrive while the modal loop
         ' runs.
         _FrmProgressBar.ShowDialog()
+        _FrmProgressBar.Dispose()
     End Sub
 
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
@@ -120,6 +122,8 @@ Public Class FrmNewSharing
     End Sub
 
     Private Sub PathTreeView_AfterLabelEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles PathTreeView.AfterLabelEdit
+        ' A cancelled or unchanged edit gives no label, so there is nothing to rename.
+        If e.Label Is Nothing Then Exit Sub
         Dim Info As SpaceInfo = GetSpaceInfo(PathTreeView.SelectedNode)
         Dim result As IPCCore.Channel.CreateNewFolderEventArgs.ResultType = _
             ChannelHelper.RenameFolder(Info.UserName, Info.SpaceName, e.Node.Tag, e.Label)
@@ -198,16 +202,20 @@ Public Class FrmNewSharing
     End Sub
 
     Private Sub CreateBackgroundWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles CreateBackgroundWorker.DoWork
-        Dim Info As SpaceInfo = e.Argument
         ' The share request holds one target: the selected folder's id with its user and space
         ' names.
-        e.Result = ChannelHelper.NewSharing(_Paths, New Object()() {New Object() {PathTreeView.SelectedNode.Tag, Info.UserName, Info.SpaceName}})
+        e.Result = ChannelHelper.NewSharing(_Paths, New Object()() {e.Argument})
     End Sub
 
     Private Sub CreateBackgroundWorker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles CreateBackgroundWorker.RunWorkerCompleted
         ' CanClose is set before Close so the progress window accepts this close.
         _FrmProgressBar.CanClose = True
         _FrmProgressBar.Close()
+        ' A failed call, such as an unavailable channel, is told to the user.
+        If e.Error IsNot Nothing Then
+            MsgBox(e.Error.Message, MsgBoxStyle.Information)
+            Exit Sub
+        End If
         ' Only Success closes this dialog with OK; any other result keeps it open so another
         ' folder can be chosen.
         Select Case CType(e.Result, IPCCore.Channel.CreateNewFolderEventArgs.ResultType)

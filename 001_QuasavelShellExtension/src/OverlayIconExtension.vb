@@ -64,10 +64,11 @@ Public Class OverlayIconExtension
 
 
             ' The subkey is named after the display name and its default value is the braced GUID,
-            ' e.g. "{5D0FC981-D9EB-41f2-A419-9477F1429F38}". Errors are swallowed, so registration
-            ' carries on.
+            ' e.g. "{5D0FC981-D9EB-41f2-A419-9477F1429F38}". Errors are thrown on, so RegAsm
+            ' reports them.
             My.Computer.Registry.SetValue(String.Format("HKEY_LOCAL_MACHINE\Software\Microsoft\Windows\CurrentVersion\Explorer\ShellIconOverlayIdentifiers\{0}", displayName), "", guid)
         Catch
+            Throw
         End Try
     End Sub
 

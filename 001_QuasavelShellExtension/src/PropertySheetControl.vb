@@ -107,9 +107,10 @@ Partial Public Class PropertySheetControl
     Public Function PropSheetPageProc(ByVal hWnd As IntPtr, ByVal uMsg As PSPCB, ByRef PSP As PROPSHEETPAGE) As UInteger
         Select Case uMsg
             Case PSPCB.PSPCB_RELEASE
-                'release memory
-                Marshal.FreeHGlobal(PSP.lParam)
+                'release memory: the dialog template from GetTemplate, and this control
+                Marshal.FreeHGlobal(PSP.pszTemplate)
                 SyncRemove(_AvailableList, Me)
+                Dispose()
                 Exit Select
             Case PSPCB.PSPCB_CREATE
                 'most of the time we simply return 1, however it is possible

@@ -97,8 +97,8 @@ Public Class PropertySheetExtension
 
 
             ' Lists the GUID under Approved with the display name as data, then hooks the same
-            ' GUID into six shell classes. A failure stops the remaining writes without being
-            ' reported, so earlier keys may remain.
+            ' GUID into six shell classes. A failure stops the remaining writes and is thrown on,
+            ' so RegAsm reports it; earlier keys may remain.
             My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Microsoft\Windows\CurrentVersion\Shell Extensions\Approved", guid, displayName)
 
             My.Computer.Registry.SetValue(String.Format("HKEY_CLASSES_ROOT\*\shellex\PropertySheetHandlers\{0}", displayName), "", guid)
@@ -109,6 +109,7 @@ Public Class PropertySheetExtension
             My.Computer.Registry.SetValue(String.Format("HKEY_CLASSES_ROOT\Folder\shellex\PropertySheetHandlers\{0}", displayName), "", guid)
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

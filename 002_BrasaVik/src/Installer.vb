@@ -74,11 +74,17 @@ Imports System.Reflection
                 Using BLR As RegistryKey = R64.CreateSubKey("Software\Quasavel\Live", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                     BLR.SetValue("OverlayIcon", String.Format("{0}\OverlayIcon.ico", ParentPath), RegistryValueKind.String)
                     BLR.SetValue("FileList", String.Format("{0}\FileList.ini", ParentPath), RegistryValueKind.String)
+
+                    ' As on 32-bit systems below, an empty or absent Culture parameter clears it.
+                    If String.IsNullOrEmpty(Context.Parameters("Culture")) Then
+                        BLR.DeleteValue("Culture", False)
+                    Else
+                        BLR.SetValue("Culture", Context.Parameters("Culture"), RegistryValueKind.String)
+                    End If
                 End Using
             Catch
             End Try
-            ' Returns here on 64-bit systems, so the Culture value below is only set or
-            ' cleared on 32-bit systems.
+            ' Returns here on 64-bit systems, after the Culture value above.
             Exit Sub
         End If
 
@@ -124,8 +130,9 @@ Imports System.Reflection
     Declare Unicode Function SHSetLocalizedName Lib "shell32.dll" (ByVal pszPath As String, ByVal pszResModule As String, ByVal idsRes As Integer) As Boolean
 
     ''' <summary>
-    ''' Stops the service and UI, empties the install folder, then repeats the uninstall
-    ''' teardown and sets Uninstalled so OnBeforeUninstall skips it.
+    ''' Stops the service and UI, unregisters the shell extension, empties the install folder,
+    ''' then repeats the rest of the uninstall teardown and sets Uninstalled so OnBeforeUninstall
+    ''' skips it.
     ''' </summary>
     Protected Overrides Sub OnBeforeRollback(ByVal savedState As System.Collections.IDictionary)
         MyBase.OnBeforeRollback(savedState)
@@ -142,6 +149,9 @@ Imports System.Reflection
             For Each UIP As Process In Process.GetProcessesByName("LordaRel")
                 UIP.Kill()
             Next
+
+            ' The extension is unregistered, RegAsm waited for, while its file is still there.
+            Process.Start(RegAsmPath, String.Format("/silent /nologo /unregister ""{0}\Shell Extension\Quasavel.Shell.Extension.dll"" /codebase", My.Computer.FileSystem.GetParentPath(Assembly.GetAssembly(GetType(Installer)).Location))).WaitForExit()
 
             Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
                 RUR.DeleteValue(UIName, False)
@@ -199,10 +209,6 @@ Imports System.Reflection
                 Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
                     If RUR IsNot Nothing Then RUR.DeleteValue(UIName, False)
                 End Using
-
-                ' Process.Start does not wait, so RegAsm may still be unregistering the
-                ' extension while later steps run.
-                Process.Start(RegAsmPath, String.Format("/silent /nologo /unregister ""{0}\Shell Extension\Quasavel.Shell.Extension.dll"" /codebase", Path))
             Catch
             End Try
 

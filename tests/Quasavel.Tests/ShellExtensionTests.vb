@@ -77,6 +77,7 @@ Public Class ShellExtensionTests
 
     <Fact>
     Public Sub NewSharingNumbersRepeatedFolderNamesAndShares()
+        Dim Offline As FrmNewSharing
         Using Service As New StandIn
             Service.SignIn()
             Dim Report As String = Directory.CreateDirectory(Path.Combine(Service.Root, "Report")).FullName
@@ -94,12 +95,34 @@ Public Class ShellExtensionTests
                     Dialog.Find(Of Button)("CreateFolderButton").PerformClick()
                     Created.Add(Tree.SelectedNode.Text)
                 Next
+                ' A label edit left with its text unchanged gives no label: no rename is asked
+                ' for, so no message shows.
+                Dim Texts As New List(Of String)
+                Using New ModalAnswer(Function(Window) ModalAnswer.MessageBox(Window, DialogResult.OK, Texts))
+                    Tree.SelectedNode.BeginEdit()
+                    Tree.SelectedNode.EndEdit(False)
+                End Using
+                Assert.Empty(Texts)
                 Dialog.Find(Of Button)("OK_Button").PerformClick()
                 WaitFor(Function() Dialog.DialogResult = DialogResult.OK)
             End Using
 
             Assert.Equal({"New Folder", "New Folder (1)"}, Created)
             Assert.Equal("Home/Documents/New Folder (1)/Report", ChannelHelper.SharingList({Report}).Single.SharePath)
+            Offline = New FrmNewSharing({Report})
+        End Using
+
+        ' The service has stopped since the dialog opened: OK tells the user, and the dialog stays.
+        Using Offline
+            Offline.Show()
+            Dim Tree As TreeView = Offline.Find(Of TreeView)("PathTreeView")
+            Tree.SelectedNode = Tree.Nodes("demo").Nodes("Home").Nodes("Documents")
+            Dim Texts As New List(Of String)
+            Using New ModalAnswer(Function(Window) ModalAnswer.MessageBox(Window, DialogResult.OK, Texts))
+                Offline.Find(Of Button)("OK_Button").PerformClick()
+            End Using
+            Assert.Contains(Global.Quasavel.Shell.Extension.My.Resources.ShellExtension.QuasavelLiveDisconnected, Texts.Single)
+            Assert.NotEqual(DialogResult.OK, Offline.DialogResult)
         End Using
     End Sub
 

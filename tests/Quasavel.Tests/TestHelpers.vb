@@ -95,7 +95,8 @@ Friend Class ModalAnswer
     ''' </summary>
     Public Shared Function MessageBox(ByVal Box As Form, ByVal Result As DialogResult, ByVal Texts As List(Of String)) As Boolean
         If Box.GetType.Name <> "MessageBoxForm" Then Return False
-        Texts.Add(String.Join(" ", Box.Controls.Cast(Of Control).Select(Function(Item) Item.Text)))
+        ' Mono's message box draws its text, kept in the field msgbox_text.
+        Texts.Add(CStr(Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Box)))
         Box.DialogResult = Result
         Return True
     End Function
