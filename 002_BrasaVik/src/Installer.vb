@@ -150,12 +150,12 @@ Imports System.Reflection
                 UIP.Kill()
             Next
 
-            ' The extension is unregistered, RegAsm waited for, while its file is still there.
-            Process.Start(RegAsmPath, String.Format("/silent /nologo /unregister ""{0}\Shell Extension\Quasavel.Shell.Extension.dll"" /codebase", My.Computer.FileSystem.GetParentPath(Assembly.GetAssembly(GetType(Installer)).Location))).WaitForExit()
-
             Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
                 RUR.DeleteValue(UIName, False)
             End Using
+
+            ' The extension is unregistered, RegAsm waited for, while its file is still there.
+            Process.Start(RegAsmPath, String.Format("/silent /nologo /unregister ""{0}\Shell Extension\Quasavel.Shell.Extension.dll"" /codebase", My.Computer.FileSystem.GetParentPath(Assembly.GetAssembly(GetType(Installer)).Location))).WaitForExit()
         Catch
         End Try
 
