@@ -93,9 +93,9 @@ Public Class FrmAppFlowData
             SumData(3) += Data.DownloadBytes
         Next
         ' The combined group is added only after the loop, once every record has been added to the
-        ' per-path totals.
-        AppAndExeDic.Add(My.Resources.UI.All, TotalPathFlowDataDic.Select(Function(Traffic) New App.FlowData(Traffic.Key, Traffic.Value(0), Traffic.Value(1), Traffic.Value(2), Traffic.Value(3))).ToList)
-        Dim AppList As App() = Array.ConvertAll(AppAndExeDic.ToArray, Function(Data)
+        ' per-path totals. It is kept beside the app groups, so an app named like it keeps its own.
+        Dim AllGroup As New KeyValuePair(Of String, List(Of App.FlowData))(My.Resources.UI.All, TotalPathFlowDataDic.Select(Function(Traffic) New App.FlowData(Traffic.Key, Traffic.Value(0), Traffic.Value(1), Traffic.Value(2), Traffic.Value(3))).ToList)
+        Dim AppList As App() = Array.ConvertAll(AppAndExeDic.Concat({AllGroup}).ToArray, Function(Data)
                                                                           Dim MySortFlowDatas As App.FlowData() = Data.Value.ToArray
                                                                           ' Sorts the flow records in parallel with their path
                                                                           ' keys, so each group lists its executables by path.

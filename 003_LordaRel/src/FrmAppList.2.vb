@@ -39,7 +39,7 @@ Partial Public Class FrmAppList
 			' Painting is clipped to the button area, and the previous clip is restored at the
 			' end, so the image and label cannot spill into neighbouring parts.
 			Dim OldRegion = g.Clip
-			g.Clip = New Region(Position)
+			g.SetClip(Position)
 			Dim CollectionButtonPosition = New Rectangle(Position.Left + GetCenter(Position.Width, CommandCollectionButton.Width), Position.Top + 20 - _CommandBarTop + GetCenter(40, CommandCollectionButton.Height), CommandCollectionButton.Width, CommandCollectionButton.Height)
 			Dim pt = PointToClient(Control.MousePosition)
 			' The pressed image shows while the pointer is inside with the left button held, and
@@ -53,8 +53,11 @@ Partial Public Class FrmAppList
 			Else
 				g.DrawImage(CommandCollectionButton, CollectionButtonPosition)
 			End If
-			TextRenderer.DrawText(g, My.Resources.UI.CollectButton, New Font(TextFont, 9.0!, FontStyle.Regular, GraphicsUnit.Point), New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(&H79, &H6A, &H56), TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+			Using LabelFont As New Font(TextFont, 9.0!, FontStyle.Regular, GraphicsUnit.Point)
+				TextRenderer.DrawText(g, My.Resources.UI.CollectButton, LabelFont, New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(&H79, &H6A, &H56), TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+			End Using
 			g.Clip = OldRegion
+			OldRegion.Dispose()
 		End If
 	End Sub
 
@@ -100,7 +103,7 @@ Partial Public Class FrmAppList
 		Dim app = If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, SelectedApp, MouseOnApp)
 		If app IsNot Nothing Then
 			Dim OldRegion = g.Clip
-			g.Clip = New Region(Position)
+			g.SetClip(Position)
 			Dim ExecuteButtonPosition = New Rectangle(Position.Left + GetCenter(Position.Width, CommandExecuteButton.Width), Position.Top + 20 - _CommandBarTop + GetCenter(40, CommandExecuteButton.Height), CommandExecuteButton.Width, CommandExecuteButton.Height)
 			Dim pt = PointToClient(Control.MousePosition)
 			If Position.Contains(pt) Then
@@ -112,8 +115,11 @@ Partial Public Class FrmAppList
 			Else
 				g.DrawImage(CommandExecuteButton, ExecuteButtonPosition)
 			End If
-			TextRenderer.DrawText(g, My.Resources.UI.ExecuteButton, New Font(TextFont, 9.0!, FontStyle.Regular, GraphicsUnit.Point), New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(&H79, &H6A, &H56), TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+			Using LabelFont As New Font(TextFont, 9.0!, FontStyle.Regular, GraphicsUnit.Point)
+				TextRenderer.DrawText(g, My.Resources.UI.ExecuteButton, LabelFont, New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(&H79, &H6A, &H56), TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+			End Using
 			g.Clip = OldRegion
+			OldRegion.Dispose()
 		End If
 	End Sub
 

@@ -273,8 +273,10 @@ Partial Public Class FrmAppList
     Private Sub DrawAppListScrollBar(g As Graphics, Position As Rectangle, ClipRectangle As Rectangle)
         ' The dark track is inset 3 pixels per side, and the lighter fill 1 more, leaving a
         ' dark border.
-        g.FillRectangle(New SolidBrush(Color.FromArgb(89, 87, 87)), Position.X + 3, Position.Y, Position.Width - 6, Position.Height)
-        g.FillRectangle(New SolidBrush(Color.FromArgb(220, 221, 221)), Position.X + 4, Position.Y + 1, Position.Width - 8, Position.Height - 2)
+        Using TrackBrush As New SolidBrush(Color.FromArgb(89, 87, 87)), FillBrush As New SolidBrush(Color.FromArgb(220, 221, 221))
+            g.FillRectangle(TrackBrush, Position.X + 3, Position.Y, Position.Width - 6, Position.Height)
+            g.FillRectangle(FillBrush, Position.X + 4, Position.Y + 1, Position.Width - 8, Position.Height - 2)
+        End Using
 
         ' The thumb is drawn only after login.
         If IsLogin Then
@@ -415,7 +417,7 @@ Partial Public Class FrmAppList
         Dim oldClip As Region = g.Clip
         ' Limits drawing to the button; the old clip is restored at the end so later painting
         ' is not confined.
-        g.Clip = New Region(Position)
+        g.SetClip(Position)
         ' The icon is centred in a 40-pixel band, and the label fills a 20-pixel band under
         ' it. Subtracting _CommandBarTop moves both up as that value grows, and the clip hides
         ' whatever leaves Position.
@@ -432,8 +434,11 @@ Partial Public Class FrmAppList
         End If
         ' PreserveGraphicsClipping makes TextRenderer honour g.Clip, so the label stays inside
         ' the button.
-        TextRenderer.DrawText(g, My.Resources.UI.DeleteButton, New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point), New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        Using LabelFont As New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point)
+            TextRenderer.DrawText(g, My.Resources.UI.DeleteButton, LabelFont, New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        End Using
         g.Clip = oldClip
+        oldClip.Dispose()
     End Sub
 
     Private Sub CommandDeleteButtonClick(e As EventArgs)
@@ -487,7 +492,7 @@ Partial Public Class FrmAppList
         Dim currentApp As App = If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, _SelectedApp, MouseOnApp)
         If currentApp Is Nothing Then Exit Sub
         Dim oldClip As Region = g.Clip
-        g.Clip = New Region(Position)
+        g.SetClip(Position)
         Dim rectButton As New Rectangle(Position.Left + GetCenter(Position.Width, CommandShareButton.Width), Position.Top + 20 - _CommandBarTop + GetCenter(40, CommandShareButton.Height), CommandShareButton.Width, CommandShareButton.Height)
         Dim pt As Point = PointToClient(MousePosition)
         If Position.Contains(pt) Then
@@ -499,8 +504,11 @@ Partial Public Class FrmAppList
         Else
             g.DrawImage(CommandShareButton, rectButton)
         End If
-        TextRenderer.DrawText(g, My.Resources.UI.ShareButton, New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point), New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        Using LabelFont As New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point)
+            TextRenderer.DrawText(g, My.Resources.UI.ShareButton, LabelFont, New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        End Using
         g.Clip = oldClip
+        oldClip.Dispose()
     End Sub
 
     Private Sub CommandShareButtonClick(e As EventArgs)
@@ -543,7 +551,7 @@ Partial Public Class FrmAppList
         Dim currentApp As App = If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, _SelectedApp, MouseOnApp)
         If currentApp Is Nothing Then Exit Sub
         Dim oldClip As Region = g.Clip
-        g.Clip = New Region(Position)
+        g.SetClip(Position)
         Dim rectButton As New Rectangle(Position.Left + GetCenter(Position.Width, CommandShortcutButton.Width), Position.Top + 20 - _CommandBarTop + GetCenter(40, CommandShortcutButton.Height), CommandShortcutButton.Width, CommandShortcutButton.Height)
         Dim pt As Point = PointToClient(MousePosition)
         If Position.Contains(pt) Then
@@ -555,8 +563,11 @@ Partial Public Class FrmAppList
         Else
             g.DrawImage(CommandShortcutButton, rectButton)
         End If
-        TextRenderer.DrawText(g, My.Resources.UI.ShortcutButton, New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point), New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        Using LabelFont As New Font(TextFont, 9.0F, FontStyle.Regular, GraphicsUnit.Point)
+            TextRenderer.DrawText(g, My.Resources.UI.ShortcutButton, LabelFont, New Rectangle(Position.Left, Position.Top + 20 - _CommandBarTop + 40, Position.Width, 20), Color.FromArgb(121, 106, 86), TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.PreserveGraphicsClipping)
+        End Using
         g.Clip = oldClip
+        oldClip.Dispose()
     End Sub
 
     Private Sub CommandShortcutButtonClick(e As EventArgs)

@@ -189,7 +189,9 @@ Public Class FrmAppListOrganizeCategories
             Dim measuredString = Size.Ceiling(e.Graphics.MeasureString(item.Item2, Font))
             ' Text starts past the 36-pixel icon column and is centred in the 36-pixel item
             ' height. A 12-pixel-high name is drawn at Y + 12.
-            e.Graphics.DrawString(item.Item2, Font, New SolidBrush(ForeColor), e.Bounds.X + 36, e.Bounds.Y + (36 - measuredString.Height) / 2, StringFormat.GenericTypographic)
+            Using TextBrush As New SolidBrush(ForeColor)
+                e.Graphics.DrawString(item.Item2, Font, TextBrush, e.Bounds.X + 36, e.Bounds.Y + (36 - measuredString.Height) / 2, StringFormat.GenericTypographic)
+            End Using
         End If
     End Sub
 

@@ -51,7 +51,8 @@ Public Class FrmInitSelectSpace
             Throw
         End Try
         SpaceListBox.Items.AddRange(Computers)
-        SpaceListBox.SelectedIndex = 0
+        ' An empty list has no first space to select.
+        If Computers.Length > 0 Then SpaceListBox.SelectedIndex = 0
     End Sub
 
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click

@@ -94,7 +94,7 @@ Partial Class FrmInputBox
         Me.Name = "FrmInputBox"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-        Me.Text = "文字輸入"
+        MyBase.Text = "文字輸入"
         Me.TableLayoutPanel1.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()

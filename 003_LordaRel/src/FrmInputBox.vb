@@ -15,7 +15,8 @@ Public Class FrmInputBox
 
         OK_Button.Text = My.Resources.OK
         Cancel_Button.Text = My.Resources.Cancel
-        Me.Text = My.Resources.UI.InputBoxText
+        ' Text is the input box here; the window caption is the base Form's Text.
+        MyBase.Text = My.Resources.UI.InputBoxText
     End Sub
 
     ' 處理按一下 [確定] 按鈕時的動作。

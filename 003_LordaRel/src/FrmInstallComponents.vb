@@ -18,10 +18,11 @@ Public Class FrmInstallComponents
         Me.DownloadProgressBar.Maximum = DownloadSize
         Me.InstallProgressBar.Maximum = AllComponentCount
 
-        ' For example, 1000 bytes and 3 components give a share of 334, so the overall maximum is
-        ' 1000 + 1002 = 2002.
+        ' For example, 1000 bytes and 3 components give a share of 334, so the overall total is
+        ' 1000 + 1002 = 2002. The overall bar counts that total in halves (here 1001), so it fits
+        ' an Integer for any download size the download bar takes.
         Me._ComponentProgress = Math.Ceiling(DownloadSize / AllComponentCount)
-        Me.AllProgressBar.Maximum = DownloadSize + _ComponentProgress * AllComponentCount
+        Me.AllProgressBar.Maximum = (DownloadSize + CLng(_ComponentProgress) * AllComponentCount) \ 2
     End Sub
 
     Public Property DownloadingSize() As Long
@@ -57,7 +58,7 @@ Public Class FrmInstallComponents
     End Sub
 
     Private Sub SetAllProgress()
-        ' For example, 500 bytes and one component installed give 500 + 334 = 834 of 2002.
-        AllProgressBar.Value = DownloadProgressBar.Value + InstallProgressBar.Value * Me._ComponentProgress
+        ' For example, 500 bytes and one component installed give (500 + 334) \ 2 = 417 of 1001.
+        AllProgressBar.Value = (DownloadProgressBar.Value + CLng(InstallProgressBar.Value) * Me._ComponentProgress) \ 2
     End Sub
 End Class

@@ -31,10 +31,13 @@ Public Class FrmSelectAppShortCutType
 
             Catch ex As UnauthorizedAccessException
                 ' Access refused: show the web login and, only if it returns OK, retry the sign-in
-                ' once; an exception from the retry reaches the outer handler.
+                ' once; an exception from the retry reaches the outer handler. A cancelled login
+                ' returns, leaving the dialog open as other failures do.
                 Using shortCutTypeFrm As New FrmWebLogin()
                     If shortCutTypeFrm.ShowDialog() = DialogResult.OK Then
                         ipcChannel.OnVirtualDiskLogin(pid, isStartWithWindows, shareType)
+                    Else
+                        Return
                     End If
                 End Using
             Catch ex As Exception

@@ -28,7 +28,9 @@ Public Class FrmSelectInitType
         If SelectedInitType = InitType.Move Then
             ' Moving settings needs a storage space picked first. If that dialog does not return
             ' OK, this form stays open with the same choice and no result.
-            If Not (New FrmInitSelectSpace).ShowDialog = DialogResult.OK Then Exit Sub
+            Using SelectSpace As New FrmInitSelectSpace
+                If Not SelectSpace.ShowDialog = DialogResult.OK Then Exit Sub
+            End Using
         End If
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()

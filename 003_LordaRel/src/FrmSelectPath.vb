@@ -41,7 +41,7 @@ Public Class FrmSelectPath
             Case SelectPathType.SaveFile
                 ' In save mode only the parent folder has to exist, because the file itself is
                 ' meant to be created.
-                If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.GetParentPath(PathTextBox.Text)) = False Then
+                If My.Computer.FileSystem.DirectoryExists(GetParentPath(PathTextBox.Text)) = False Then
                     MsgBox(Global.LordaRel.My.Resources.UI.FolderNotExisted, MsgBoxStyle.Information)
                     Exit Sub
                 End If
@@ -129,7 +129,7 @@ Public Class FrmSelectPath
                     ErrorProvider.SetError(PathTextBox, String.Empty)
                 End If
             Case SelectPathType.SaveFile
-                If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.GetParentPath(PathTextBox.Text)) = False Then
+                If My.Computer.FileSystem.DirectoryExists(GetParentPath(PathTextBox.Text)) = False Then
                     ErrorProvider.SetError(PathTextBox, Global.LordaRel.My.Resources.UI.FolderNotExisted)
                 Else
                     ErrorProvider.SetError(PathTextBox, String.Empty)
@@ -142,6 +142,20 @@ Public Class FrmSelectPath
                 End If
         End Select
     End Sub
+
+    ''' <summary>
+    ''' The folder that would hold the file at Path; Nothing when Path is empty or not a valid path,
+    ''' which then counts as a folder that does not exist.
+    ''' </summary>
+    Private Shared Function GetParentPath(ByVal Path As String) As String
+        Try
+            Return My.Computer.FileSystem.GetParentPath(Path)
+        Catch ex As ArgumentException
+            Return Nothing
+        Catch ex As NotSupportedException
+            Return Nothing
+        End Try
+    End Function
 
     ''' <summary>
     ''' This selects both which browse dialog opens and which existence check OK requires.

@@ -479,14 +479,15 @@ Partial Public Class FrmAppList
         ' Started here on the UI thread and stopped in the BeginInvoke callback once the lists are
         ' in place.
         _ProgressTimer.Start()
-        Dim t = New Thread(AddressOf GettingCustomizeAppList)
+        Dim t = New Thread(AddressOf GettingCustomizeAppList) With {.IsBackground = True}
         t.Start()
     End Sub
     Private Sub GettingCustomizeAppList()
         Dim pid = Process.GetCurrentProcess().Id
         Dim ipcChannel As Channel
         ' Retries every 500 ms with no limit and discards every error from GetChannel, so this
-        ' thread only moves on once a channel exists.
+        ' thread only moves on once a channel exists. It is a background thread, so its retries
+        ' do not keep the process alive after the window closes.
         Do
             Try
                 ipcChannel = Channel.GetChannel()
@@ -497,9 +498,9 @@ Partial Public Class FrmAppList
         Loop
         Dim list As AppListCategory()
         Try
-            ' Any failure of the call leaves an empty list, so only the two built-in categories
-            ' are shown.
-            list = ipcChannel.OnGetAppList(pid, Globalization.CultureInfo.CurrentUICulture.LCID)
+            ' Any failure of the call, or a null reply, leaves an empty list, so only the two
+            ' built-in categories are shown.
+            list = If(ipcChannel.OnGetAppList(pid, Globalization.CultureInfo.CurrentUICulture.LCID), New AppListCategory() {})
         Catch
             list = New AppListCategory() {}
         End Try
@@ -532,7 +533,7 @@ Partial Public Class FrmAppList
     ''' </summary>
     Private Sub GetSystemAppList()
         _ProgressTimer.Start()
-        Dim t = New Thread(AddressOf GettingSystemAppList)
+        Dim t = New Thread(AddressOf GettingSystemAppList) With {.IsBackground = True}
         t.Start()
     End Sub
     Private Sub GettingSystemAppList()
@@ -564,8 +565,10 @@ Partial Public Class FrmAppList
         Dim systemclassificationlist = New List(Of SystemCategory)(Array.ConvertAll(list, Function(Category) New SystemCategory(Category, applist, classificationlist)))
 
         ' Runs the UI updates on the form's thread, then stops the progress timer that was started
-        ' before the worker began.
-        BeginInvoke(New Action(
+        ' before the worker began. BeginInvoke throws once the window handle is gone, when the form
+        ' closed during loading, and that is ignored here.
+        Try
+            BeginInvoke(New Action(
                                  Sub()
                                      InitAppList(New ClassificationBase() {RecentlyAppsCategory, AllAppsCategory}, systemclassificationlist.ToArray)
                                      ShowType = ShowTypes.All
@@ -573,6 +576,9 @@ Partial Public Class FrmAppList
                                      CreateBitmap()
                                      Invalidate()
                                  End Sub))
+        Catch
+
+        End Try
     End Sub
     Private Sub SetSelectedClassification(value As ClassificationBase)
         ' Sums the heights of every category above the chosen one to get its scroll offset. For

@@ -34,4 +34,19 @@ Public Class AppFlowDataTests
             Assert.Equal(Expected, Enumerable.Range(0, Rows.VirtualListSize).Select(Function(Index) String.Join("|", Rows.Items(Index).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(SubItem) SubItem.Text))))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnAppNamedLikeTheCombinedGroupKeepsItsOwnGroup()
+        Const Editor As String = "Q:\$Apps\TextPad\TextPad.exe"
+        Dim Named As String = LordaRel.My.Resources.UI.All.ToLower
+        Using Service As New ServiceDomain(New ServiceAnswers With {.FlowDatas = {Flow(Named, Editor, 100, 1000)}}), Form As New FrmAppFlowData
+            Dim Rows As ListView = CType(Form.Controls.Find("AppFlowListView", True).Single, ListView)
+            ' One refresh on the test's thread, where a failure reaches the test.
+            Invoke(Form, "UpdateTimer_Tick", Form, EventArgs.Empty)
+            ServiceDomain.ShowUntil(Form, Function() Rows.VirtualListSize > 0)
+
+            Dim Expected As String() = {Row(LordaRel.My.Resources.UI.All, 100, 1000), Row(Editor, 100, 1000), Row(Named, 100, 1000), Row(Editor, 100, 1000)}
+            Assert.Equal(Expected.OrderBy(Function(Text) Text, StringComparer.Ordinal), Enumerable.Range(0, Rows.VirtualListSize).Select(Function(Index) String.Join("|", Rows.Items(Index).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(SubItem) SubItem.Text))).OrderBy(Function(Text) Text, StringComparer.Ordinal))
+        End Using
+    End Sub
 End Class

@@ -80,7 +80,26 @@ Public Class DialogsTests
                 Assert.Equal(Item.Item3, Dialog.Path)
             End Using
         Next
+
+        ' In save mode an empty path has no folder: the box shows the error and OK the message.
+        Using Dialog As New LordaRel.FrmSelectPath(Path.Combine(Folder, "b.txt"), False, "Text|*.txt", LordaRel.FrmSelectPath.SelectPathType.SaveFile)
+            Dim PathBox As TextBox = CType(Dialog.Controls.Find("PathTextBox", True).Single, TextBox)
+            Dialog.Show()
+            PathBox.Text = String.Empty
+            Assert.Equal(LordaRel.My.Resources.UI.FolderNotExisted, Field(Of ErrorProvider)(Dialog, "ErrorProvider").GetError(PathBox))
+            Assert.Equal(LordaRel.My.Resources.UI.FolderNotExisted, PressOK(Dialog))
+            Assert.Equal(DialogResult.None, Dialog.DialogResult)
+        End Using
         Directory.Delete(Folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub FrmInputBoxCaptionIsItsTitleAndTheBoxStartsEmpty()
+        Using Dialog As New LordaRel.FrmInputBox
+            ' Text is the input box; Mono keeps the caption in the Control's field text.
+            Assert.Equal(String.Empty, Dialog.Text)
+            Assert.Equal(LordaRel.My.Resources.UI.InputBoxText, GetType(Control).GetField("text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Dialog))
+        End Using
     End Sub
 
     <Fact>

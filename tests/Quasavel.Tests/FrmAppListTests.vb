@@ -197,6 +197,20 @@ Public Class FrmAppListTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ANullCategoryListShowsTheBuiltInsAndAListAfterTheWindowClosedIsDropped()
+        ' The service answers Nothing for the user's categories.
+        Using Service As New ServiceDomain(New ServiceAnswers), Form As New FrmAppList()
+            Assert.NotEqual(IntPtr.Zero, Form.Handle)
+            Invoke(Form, "GettingCustomizeAppList")
+            WaitFor(Function() Field(Of ClassificationBase())(Form, "_ClassificationList") IsNot Nothing)
+            Assert.Equal({"RecentlyCategory", "AllAppCategory"}, Field(Of ClassificationBase())(Form, "_ClassificationList").Select(Function(c) c.GetType.Name))
+
+            Form.Dispose()
+            Invoke(Form, "GettingSystemAppList")
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Boxes"

@@ -112,8 +112,8 @@ Friend Class OpenWithRegistry
 End Class
 
 ''' <summary>
-''' The answers a ServiceDomain gives: drive letter, account, open-with lists, an app's open actions
-''' and the traffic records.
+''' The answers a ServiceDomain gives: drive letter, account, open-with lists, an app's open actions,
+''' the traffic records, the spaces and the user's app categories.
 ''' </summary>
 <Serializable>
 Friend Class ServiceAnswers
@@ -122,6 +122,8 @@ Friend Class ServiceAnswers
     Public OpenWithApps As Channel.OpenWithApp()()
     Public OpenActions As Channel.AppOpenActionsWithExtensions
     Public FlowDatas As Channel.AppFlowData() = {}
+    Public Computers As String() = {}
+    Public AppList As Channel.AppListCategory()
 End Class
 
 ''' <summary>
@@ -146,6 +148,8 @@ Friend Class ServiceDomain
                                                    End Sub
             AddHandler Service.GetAppOpenActionsWithExtensions, Sub(sender, e) e.Result = Answers.OpenActions
             AddHandler Service.GetAppFlowDatas, Sub(sender, e) e.Result = Answers.FlowDatas
+            AddHandler Service.GetComputers, Sub(sender, e) e.Result = Answers.Computers
+            AddHandler Service.GetAppList, Sub(sender, e) e.Result = Answers.AppList
         End Sub
 
         ''' <summary>

@@ -49,6 +49,14 @@ Public Class StartTests
             Assert.Equal(Installed(0).Maximum, Installed(0).Value)
             Assert.Equal({3, 3}, {Installed(1).Value, Installed(1).Maximum})
         End Using
+
+        ' A download a bit over a gigabyte: its overall bar, download and components, still fits.
+        Using Big As New FrmInstallComponents(1100000000L, 3)
+            Big.DownloadingSize = 1100000000L
+            Big.InstalledComponentCount = 3
+            Dim All As ProgressBar = Big.Find(Of ProgressBar)("AllProgressBar")
+            Assert.Equal(All.Maximum, All.Value)
+        End Using
     End Sub
 
     ''' <summary>
@@ -81,6 +89,35 @@ Public Class StartTests
             Assert.Equal(Initialized, Channel.GetChannel().OnIsInitialized(String.Empty))
             Thread.Sleep(500)
             Assert.Equal(HelpOpened, File.Exists(Opened))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MoveWithNoSpacesListsNone()
+        Using Service As New ServiceDomain(New ServiceAnswers With {.Computers = {}}), SelectSpace As New FrmInitSelectSpace
+            SelectSpace.Show()
+            Application.DoEvents()
+            Assert.True(SelectSpace.Visible)
+            Assert.Empty(SelectSpace.Find(Of ListBox)("SpaceListBox").Items)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The options dialog signs in; when the service refuses and the user closes the sign-in page,
+    ''' it stays open without a result.
+    ''' </summary>
+    <Fact>
+    Public Sub OptionsStayOpenWhenTheSignInIsCancelled()
+        Using Service As New StandIn, Options As New FrmSelectAppShortCutType, Answer As New ModalAnswer(Function(Frm)
+                                                                                                         If TypeOf Frm Is FrmWebLogin Then Frm.Close()
+                                                                                                         Return ModalAnswer.MessageBox(Frm, DialogResult.No) OrElse TypeOf Frm Is FrmWebLogin
+                                                                                                     End Function)
+            Options.Show()
+            Click(Options, "OK_Button")
+
+            Assert.True(Options.Visible)
+            Assert.Equal(DialogResult.None, Options.DialogResult)
+            Assert.False(Channel.GetChannel().OnIsInitialized(String.Empty))
         End Using
     End Sub
 
