@@ -181,7 +181,7 @@ Partial Class FrmOpenWith
         'OpenFileDialog
         '
         Me.OpenFileDialog.DefaultExt = "exe"
-        Me.OpenFileDialog.Filter = "Programs|*.exe,*.pif,*.com,*.bat,*.cmd|All Files|*.*"
+        Me.OpenFileDialog.Filter = "Programs|*.exe;*.pif;*.com;*.bat;*.cmd|All Files|*.*"
         Me.OpenFileDialog.Title = "Open with..."
         '
         'FrmOpenWith

@@ -17,35 +17,37 @@ Public Class FrmOpenWith
             If Command.Command.UseRunDll Then
                 ' rundll32 takes the quoted DLL path, a comma, then the entry parameter with no
                 ' space between them.
-                ProcessInfo = New ProcessStartInfo("%SystemRoot%\system32\rundll32.exe", String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Command))
+                ProcessInfo = New ProcessStartInfo(Environment.ExpandEnvironmentVariables("%SystemRoot%\system32\rundll32.exe"), String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Command))
             Else
                 ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Command)
             End If
-            ' A quoted "%1" is replaced first so it is not quoted twice; a bare %1 is then quoted
-            ' as well. Both "%1" and %1 become "C:\a b.txt".
-            ProcessInfo.Arguments = ProcessInfo.Arguments.Replace("""%1""", String.Format("""{0}""", _FilePath))
-            ProcessInfo.Arguments = ProcessInfo.Arguments.Replace("%1", String.Format("""{0}""", _FilePath))
             ' Strips %2, %3 and so on, stepping up until the first number not present. With "%1 %2
-            ' %4", %2 is removed and the loop stops at %3, so %4 stays.
+            ' %4", %2 is removed and the loop stops at %3, so %4 stays. This runs before the file
+            ' path goes in, so a "%20" in the path is kept.
             Dim i As Integer = 2
             Do While ProcessInfo.Arguments.Contains(String.Format("%{0}", i))
                 ProcessInfo.Arguments = ProcessInfo.Arguments.Replace(String.Format("%{0}", i), String.Empty)
                 i += 1
             Loop
+            ' A quoted "%1" is replaced first so it is not quoted twice; a bare %1 is then quoted
+            ' as well. Both "%1" and %1 become "C:\a b.txt".
+            ProcessInfo.Arguments = ProcessInfo.Arguments.Replace("""%1""", String.Format("""{0}""", _FilePath))
+            ProcessInfo.Arguments = ProcessInfo.Arguments.Replace("%1", String.Format("""{0}""", _FilePath))
             ' The launch runs on its own thread so the dialog can close without waiting for it.
-            ' Any exception there is swallowed.
+            ' Any exception there is reported as a failed open.
             Dim Opener As New Thread(
                 Sub()
                     Try
                         If Command.DDE IsNot Nothing Then
-                            ' The DDE command gets the bare path, not quoted as on the command
-                            ' line.
-                            Dim Com As String = Command.DDE.Command.Replace("%1", String.Format("{0}", _FilePath))
+                            Dim Com As String = Command.DDE.Command
                             i = 2
                             Do While Com.Contains(String.Format("%{0}", i))
                                 Com = Com.Replace(String.Format("%{0}", i), String.Empty)
                                 i += 1
                             Loop
+                            ' The DDE command gets the bare path, not quoted as on the command
+                            ' line, after %2 and on are stripped.
+                            Com = Com.Replace("%1", String.Format("{0}", _FilePath))
                             If Not Helper.OpenFileDDE(ProcessInfo, Com, Command.DDE.Application, Command.DDE.Topic, Command.DDE.Ifexec) Then
                                 MsgBox(Resource.My.Resources.UI.OpenFileFailed, MsgBoxStyle.Information)
                             End If
@@ -58,6 +60,7 @@ Public Class FrmOpenWith
                             Process.Start(ProcessInfo)
                         End If
                     Catch
+                        MsgBox(Resource.My.Resources.UI.OpenFileFailed, MsgBoxStyle.Information)
                     End Try
                 End Sub
             )
@@ -145,13 +148,13 @@ Public Class FrmOpenWith
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(F, D, L) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(F, D, L)), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
         Else
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
             ' Without the service there is no virtual disk, so no drive letter marks Quasavel apps.
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(AddressOf UpdateList), _FilePath, Nothing, Cache)
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(F, D, L) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(F, D, L)), _FilePath, Nothing, Cache)
         End If
     End Sub
 
@@ -215,8 +218,9 @@ Public Class FrmOpenWith
     End Sub
 
     ''' <summary>
-    ''' Uses ExecutablePath when it exists after environment expansion. Otherwise it uses the first
-    ''' existing entry of Paths. If neither exists, the unexpanded ExecutablePath is returned.
+    ''' Uses the expanded ExecutablePath when it exists after environment expansion. Otherwise it
+    ''' uses the first existing entry of Paths. If neither exists, the unexpanded ExecutablePath is
+    ''' returned.
     ''' </summary>
     Private Function GetPath(ByVal Command As OpenWithList.Command) As String
         Dim _Path As String = Command.ExecutablePath
@@ -227,6 +231,8 @@ Public Class FrmOpenWith
                     Exit For
                 End If
             Next
+        Else
+            _Path = Environment.ExpandEnvironmentVariables(_Path)
         End If
         Return _Path
     End Function
@@ -244,7 +250,9 @@ Public Class FrmOpenWith
     End Sub
 
     ''' <summary>
-    ''' Each toggle starts a new load. The progress bar stays up until UpdateList hides it.
+    ''' Each toggle starts a new load. Only a load for the box's current state updates the list,
+    ''' so an older load that ends later cannot overwrite it. The progress bar stays up until
+    ''' UpdateList hides it.
     ''' </summary>
     Private Sub ShowAllAppCheckBox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowAllAppCheckBox.CheckedChanged
         Dim GetListThread As New Thread(AddressOf Me.GetList)

@@ -9,9 +9,14 @@ Public Class FrmSetAssociations
 
         If System.IO.Path.GetExtension(Path).EqualsOrdinalIgnoreCase(".ico") Then
             'If it's an icon file, then load it directly
-            Using Icon As New Icon(Path)
-                Bmp = Icon.ToBitmap(16)
-            End Using
+            Try
+                Using Icon As New Icon(Path)
+                    Bmp = Icon.ToBitmap(16)
+                End Using
+            Catch
+                ' Returning Nothing lets the caller fall back to a default image.
+                Return Nothing
+            End Try
         Else
             'Else get the icon from the index
             Try
@@ -176,7 +181,7 @@ Public Class FrmSetAssociations
         Dim Ext As Extension = e.Item.Tag
 
         If e.Item.Checked Then
-            e.Item.SubItems(1).Text = If(Ext.App.FileDescription, If(Ext.OpenWith.DefaultProgid IsNot Nothing, Ext.OpenWith.DefaultProgid.Description, String.Format(Resource.My.Resources.UI.GenericFileDescription, Ext.Extension.ToUpper)))
+            e.Item.SubItems(1).Text = If(String.IsNullOrEmpty(Ext.App.FileDescription), If(Ext.OpenWith.DefaultProgid IsNot Nothing, Ext.OpenWith.DefaultProgid.Description, String.Format(Resource.My.Resources.UI.GenericFileDescription, Ext.Extension.ToUpper)), Ext.App.FileDescription)
         Else
             e.Item.SubItems(1).Text = If(Ext.OpenWith.DefaultProgid IsNot Nothing, Ext.OpenWith.DefaultProgid.Description, String.Format(Resource.My.Resources.UI.GenericFileDescription, Ext.Extension.ToUpper))
         End If

@@ -213,18 +213,24 @@ Public Class OpenWithList
                 Using rkExt As RegistryKey = RegistryOpenSubKey(hkcr, ext)
                     ExtProgId = rkExt.GetValue(Of String)(Nothing)
                     PerceivedType = rkExt.GetValue(Of String)("PerceivedType")
-                    ExtOpenWithList = RegistryEnumSubKeyNames(RegistryOpenSubKey(rkExt, "OpenWithList"))
-                    ExtOpenWithProgids = RegistryEnumValueNames(RegistryOpenSubKey(rkExt, "OpenWithProgids"))
+                    Using rkOpenWithList As RegistryKey = RegistryOpenSubKey(rkExt, "OpenWithList")
+                        ExtOpenWithList = RegistryEnumSubKeyNames(rkOpenWithList)
+                    End Using
+                    Using rkOpenWithProgids As RegistryKey = RegistryOpenSubKey(rkExt, "OpenWithProgids")
+                        ExtOpenWithProgids = RegistryEnumValueNames(rkOpenWithProgids)
+                    End Using
                 End Using
 
                 ' Then try perceived type
                 If Not String.IsNullOrWhiteSpace(PerceivedType) Then
                     Using SystemFileAssociations As RegistryKey = RegistryOpenSubKey(hkcr, "SystemFileAssociations")
                         Using rkPerceivedType As RegistryKey = RegistryOpenSubKey(SystemFileAssociations, PerceivedType)
-                            ' The perceived type's OpenWithList goes first, and Union drops exact
-                            ' duplicates.
-                            ExtOpenWithList = RegistryEnumSubKeyNames(RegistryOpenSubKey(rkPerceivedType, "OpenWithList")).
-                                Union(ExtOpenWithList).ToArray
+                            Using rkOpenWithList As RegistryKey = RegistryOpenSubKey(rkPerceivedType, "OpenWithList")
+                                ' The perceived type's OpenWithList goes first, and Union drops exact
+                                ' duplicates.
+                                ExtOpenWithList = RegistryEnumSubKeyNames(rkOpenWithList).
+                                    Union(ExtOpenWithList).ToArray
+                            End Using
                         End Using
                     End Using
                 End If
@@ -317,6 +323,7 @@ Public Class OpenWithList
                                         ExePath = ExePath.Replace("ProgramFiles", "ProgramFiles(x86)")
                                     End If
                                     If File.Exists(Environment.ExpandEnvironmentVariables(ExePath)) Then
+                                        ExePath = Environment.ExpandEnvironmentVariables(ExePath)
                                         FileExists = True
                                     Else
                                         ' For a path without an extension, each PATHEXT suffix is
@@ -556,10 +563,13 @@ Public Class OpenWithList
                     ' CurVer is followed only when it names a different progid that exists under
                     ' HKCR. Otherwise the progid's own shell is used.
                     If CurVerProgid IsNot Nothing AndAlso
-                        Not progid.EqualsOrdinalIgnoreCase(CurVerProgid) AndAlso
-                        RegistryOpenSubKey(hkcr, CurVerProgid) IsNot Nothing Then
-                        ' At current version
-                        App = GetExecutablePathFromProgid(CurVerProgid, hkcr)
+                        Not progid.EqualsOrdinalIgnoreCase(CurVerProgid) Then
+                        Using rkCurVer As RegistryKey = RegistryOpenSubKey(hkcr, CurVerProgid)
+                            If rkCurVer IsNot Nothing Then
+                                ' At current version
+                                App = GetExecutablePathFromProgid(CurVerProgid, hkcr)
+                            End If
+                        End Using
                     End If
 
                     ' Falls back to this progid's own verbs when the CurVer target yields no App.
@@ -633,8 +643,11 @@ Public Class OpenWithList
                 End If
             Next
 
+            ' The view does not merge OtherApps by name; of several apps sharing a name, the first
+            ' is kept.
             Dim OtherApps As Dictionary(Of String, App) =
-                CurrentOpenWithListView.OtherApps.ToDictionary(Function(App) App.FriendlyAppName, StringComparer.OrdinalIgnoreCase)
+                CurrentOpenWithListView.OtherApps.GroupBy(Function(App) App.FriendlyAppName, StringComparer.OrdinalIgnoreCase).
+                ToDictionary(Function(Group) Group.Key, Function(Group) Group.First, StringComparer.OrdinalIgnoreCase)
             For Each App As App In RegistryView32OpenWithListView.OtherApps
                 Dim ReadOnlyApp As App = Nothing
                 If OtherApps.TryGetValue(App.FriendlyAppName, ReadOnlyApp) AndAlso
@@ -727,13 +740,13 @@ Public Class OpenWithList
         ''' </summary>
         Private Shared Function ReadCommandLineToken(cmdline As String, startPos As Integer,
                                                      ByRef lastPos As Integer) As Tuple(Of String, String)
-            While Char.IsWhiteSpace(cmdline, startPos) AndAlso startPos < cmdline.Length
+            While startPos < cmdline.Length AndAlso Char.IsWhiteSpace(cmdline, startPos)
                 startPos += 1
             End While
 
             ' exePos is searched over the whole line, not from startPos.
             Dim exePos As Integer = cmdline.IndexOf(".exe", StringComparison.OrdinalIgnoreCase)
-            Dim quotesRequired As Boolean = cmdline(startPos) = """"c
+            Dim quotesRequired As Boolean = startPos < cmdline.Length AndAlso cmdline(startPos) = """"c
             Dim i, endPos As Integer
             Dim escape As Boolean = False
 
@@ -959,7 +972,7 @@ Public Class OpenWithList
                                 ' method adds below. That rule is removed first so the new ProgId
                                 ' can be written. RemoveAccessRule only removes a rule with the
                                 ' same identity, rights and type.
-                                Using rkUserChoice = rk.OpenSubKey("UserChoice", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.ChangePermissions)
+                                Using rkUserChoice = rk.OpenSubKey("UserChoice", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.ReadPermissions Or RegistryRights.ChangePermissions)
                                     Dim rs = rkUserChoice.GetAccessControl
                                     rs.RemoveAccessRule(New RegistryAccessRule(WindowsIdentity.GetCurrent.User,
                                                                                RegistryRights.SetValue,

@@ -17,6 +17,7 @@ Public Class AssociationsTests
             ServiceDomain.ShowUntil(Form, Function() Form.ExtensionsCount = 2)
 
             ' ".qow" opens with Qow Editor, so it starts unticked; ".qox" has no program and is ticked.
+            ' Qow Editor's icon file is missing: its row shows the generic image.
             Dim Items As ListViewItem() = Extensions.Items.Cast(Of ListViewItem).ToArray
             Assert.Equal({".qow", ".qox"}, Items.Select(Function(Item) Item.Text))
             Assert.Equal({False, True}, Items.Select(Function(Item) Item.Checked))

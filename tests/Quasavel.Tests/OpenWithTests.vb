@@ -18,7 +18,8 @@ Friend Class OpenWithRegistry
     Private Const FileExts As String = "Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\"
     Private Shared ReadOnly ClassesRootKeys As String() = {Ext, "QowFile", "QowFile.Old", "QowFile.2", "QowGone",
         "Applications\qowview.exe", "Applications\qowplay.exe", "Applications\qowother.exe", "Applications\qowhidden.exe",
-        "Applications\qowgone.exe", "Applications\qowopen.sh"}
+        "Applications\qowgone.exe", "Applications\qowopen.sh", "Applications\qowenv.exe", "Applications\qowtwin1.exe",
+        "Applications\qowtwin2.exe", "Applications\qowslides"}
     Private Shared ReadOnly CurrentUserKeys As String() = {FileExts & Ext, "Software\Classes\" & Ext,
         "Software\Classes\Quasavel.AssocFile" & Ext, "Software\Classes\Applications\qowview.exe",
         "Software\Classes\Applications\qowplay.exe", FileExts & ".qox", "Software\Classes\.qox",
@@ -40,12 +41,18 @@ Friend Class OpenWithRegistry
         End If
         Folder = Path.Combine(Path.GetTempPath, "qow" & Guid.NewGuid.ToString("N"), "Program Files")
         Directory.CreateDirectory(Folder)
-        For Each Name As String In {"qowview.exe", "qowplay.exe", "qowother.exe", "qowhidden.exe"}
+        For Each Name As String In {"qowview.exe", "qowplay.exe", "qowother.exe", "qowhidden.exe", "qowenv.exe", "qowtwin1.exe", "qowtwin2.exe", "qowslides.dll"}
             File.WriteAllText(Exe(Name), "MZ")
         Next
         ' A program that records the arguments it was started with, for the open tests.
         File.WriteAllText(Exe("qowopen.sh"), "#!/bin/sh" & vbLf & "printf '%s' ""$1"" > """ & Exe("opened.txt") & """" & vbLf)
         Process.Start("chmod", String.Format("+x ""{0}""", Exe("qowopen.sh"))).WaitForExit()
+        ' rundll32 under %SystemRoot%: records its arguments, one a line.
+        Environment.SetEnvironmentVariable("SystemRoot", Path.GetDirectoryName(Folder))
+        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Folder), "system32"))
+        File.WriteAllText(Path.Combine(Path.GetDirectoryName(Folder), "system32", "rundll32.exe"), "#!/bin/sh" & vbLf & "printf '%s\n' ""$@"" > """ & Exe("rundll.txt") & """" & vbLf)
+        Process.Start("chmod", String.Format("+x ""{0}""", Path.Combine(Path.GetDirectoryName(Folder), "system32", "rundll32.exe"))).WaitForExit()
+        Environment.SetEnvironmentVariable("QOWTESTDIR", Folder)
         ClearKeys()
 
         Using Hkcr As RegistryKey = Registry.ClassesRoot
@@ -55,6 +62,8 @@ Friend Class OpenWithRegistry
                 rkExt.CreateSubKey("OpenWithList\qowview.exe").Close()
             End Using
             Hkcr.CreateSubKey("QowFile").SetValue(Nothing, "Qow Document")
+            ' Its icon file is missing.
+            Hkcr.CreateSubKey("QowFile\DefaultIcon").SetValue(Nothing, Exe("gone.ico"))
             Verb(Hkcr, "QowFile", "open", String.Format("""{0}"" ""%1""", Exe("qowedit.exe")), "Qow Editor")
             File.WriteAllText(Exe("qowedit.exe"), "MZ")
             ' A version chain: the old progid names the current one, whose command has other
@@ -76,6 +85,12 @@ Friend Class OpenWithRegistry
             Hkcr.CreateSubKey("Applications\qowgone.exe\SupportedTypes").SetValue(Ext, String.Empty)
             Verb(Hkcr, "Applications\qowopen.sh", "open", String.Format("""{0}"" ""%1""", Exe("qowopen.sh")), "Qow Opener")
             Hkcr.CreateSubKey("Applications\qowopen.sh").SetValue(Nothing, "Qow Text")
+            ' Found only once the environment variable is expanded.
+            Verb(Hkcr, "Applications\qowenv.exe", "open", """%QOWTESTDIR%\qowenv.exe"" ""%1""", Nothing)
+            ' Two programs of one name.
+            Verb(Hkcr, "Applications\qowtwin1.exe", "open", String.Format("""{0}"" ""%1""", Exe("qowtwin1.exe")), "Qow Twin")
+            Verb(Hkcr, "Applications\qowtwin2.exe", "open", String.Format("""{0}"" ""%1""", Exe("qowtwin2.exe")), "Qow Twin")
+            Verb(Hkcr, "Applications\qowslides", "open", String.Format("%SystemRoot%\System32\rundll32.exe ""{0}"",View %1", Exe("qowslides.dll")), "Qow Slides")
         End Using
         Registry.CurrentUser.CreateSubKey(FileExts & Ext).Close()
     End Sub
@@ -107,6 +122,8 @@ Friend Class OpenWithRegistry
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ClearKeys()
+        Environment.SetEnvironmentVariable("SystemRoot", Nothing)
+        Environment.SetEnvironmentVariable("QOWTESTDIR", Nothing)
         Directory.Delete(Path.GetDirectoryName(Folder), True)
     End Sub
 End Class
@@ -231,6 +248,9 @@ Public Class OpenWithTests
             Assert.Contains("qowother.exe", Others)
             Assert.DoesNotContain("qowhidden.exe", Others)
             Assert.DoesNotContain("qowview.exe", Others)
+            ' An executable path with an environment variable; two programs of one name listed once.
+            Assert.Contains("qowenv.exe", Others)
+            Assert.Single(Others, "Qow Twin")
 
             ' With unknown apps, the missing executable is listed without a command.
             Dim WithUnknown As OpenWithList = OpenWithList.GetOpenWithList(OpenWithRegistry.Ext, True)
@@ -347,12 +367,14 @@ Public Class OpenWithTests
     Public Sub FrmOpenWithOpensTheFileWithTheChosenProgramAndCanKeepIt()
         Dim Answers As New ServiceAnswers With {.Account = "qow" & Guid.NewGuid.ToString("N"), .OpenWithApps = {New Channel.OpenWithApp() {QuasavelApp()}, New Channel.OpenWithApp() {}}}
         Using Seed As New OpenWithRegistry, Service As New ServiceDomain(Answers)
-            Dim FilePath As String = Seed.Exe("My Notes.qow")
+            ' The "%20" in the name must reach the program unchanged.
+            Dim FilePath As String = Seed.Exe("My Notes%20.qow")
             Using Form As New FrmOpenWith(FilePath)
                 ServiceDomain.ShowUntil(Form, Function() ListedApps(Form).Items.Count > 0)
                 Dim Items As ListViewItem() = ListedApps(Form).Items.Cast(Of ListViewItem).ToArray
                 Assert.Equal({"Qow Suite", "Qow Editor", "qowplay.exe", "qowview.exe"}, Items.Where(Function(Item) Item.Group Is ListedApps(Form).Groups(0)).Select(Function(Item) Item.Text))
                 Assert.Equal("Q:\$Apps\QowSuite\qow.exe", CType(Items(0).Tag, OpenWithList.App).Command.ExecutablePath)
+                Assert.Contains(Items, Function(Item) Item.Text = "qowenv.exe")
 
                 Items.Single(Function(Item) Item.Text = "Qow Opener").Selected = True
                 CType(Form.Controls.Find("AlwaysUseCheckBox", True).Single, CheckBox).Checked = True
@@ -362,6 +384,14 @@ Public Class OpenWithTests
                 ServiceDomain.RunUntil(Function() File.Exists(Seed.Exe("opened.txt")))
                 Assert.Equal(FilePath, File.ReadAllText(Seed.Exe("opened.txt")))
                 Assert.Equal("Quasavel.AssocFile.qow", Registry.CurrentUser.OpenSubKey("Software\Classes\.qow").GetValue(Nothing))
+            End Using
+            ' A program run through rundll32, which lives under %SystemRoot%.
+            Using Form As New FrmOpenWith(FilePath)
+                ServiceDomain.ShowUntil(Form, Function() ListedApps(Form).Items.Count > 0)
+                ListedApps(Form).Items.Cast(Of ListViewItem).Single(Function(Item) Item.Text = "Qow Slides").Selected = True
+                Form.AcceptButton.PerformClick()
+                ServiceDomain.RunUntil(Function() File.Exists(Seed.Exe("rundll.txt")))
+                Assert.Equal({Seed.Exe("qowslides.dll") & ",View", FilePath}, File.ReadAllLines(Seed.Exe("rundll.txt")))
             End Using
         End Using
         Directory.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Quasavel", "Quasavel Live", "OpenWith", Answers.Account), True)
