@@ -36,21 +36,11 @@ Public Class DialogsTests
     ''' Presses OK on a shown FrmSelectPath; a message box it opens is closed and its text returned.
     ''' </summary>
     Private Shared Function PressOK(ByVal Dialog As LordaRel.FrmSelectPath) As String
-        Dim Message As String = Nothing
-        Dim Closer As New Timer With {.Interval = 100}
-        AddHandler Closer.Tick, Sub()
-                                    For Each Open As Form In Application.OpenForms.Cast(Of Form).ToArray
-                                        If Open IsNot Dialog AndAlso Open.Visible Then
-                                            ' Mono's message box draws its text, kept in the field msgbox_text.
-                                            Message = CStr(Open.GetType.GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Open))
-                                            Open.Close()
-                                        End If
-                                    Next
-                                End Sub
-        Closer.Start()
-        Dialog.AcceptButton.PerformClick()
-        Closer.Stop()
-        Return Message
+        Dim Texts As New List(Of String)
+        Using New ModalAnswer(Function(Window) ModalAnswer.MessageBox(Window, DialogResult.OK, Texts))
+            Dialog.AcceptButton.PerformClick()
+        End Using
+        Return Texts.SingleOrDefault
     End Function
 
     <Fact>
