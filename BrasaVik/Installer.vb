@@ -34,18 +34,18 @@ Imports System.Reflection
         ' Reading Status throws when the service is not registered, so the service installers
         ' are only added in the Catch; an installed service in StartPending is asked to stop
         ' instead.
-        Using SSE As New ServiceController With {.ServiceName = ServiceName}
+        Using Service As New ServiceController With {.ServiceName = ServiceName}
             Try
-                If SSE.Status = ServiceControllerStatus.StartPending Then
+                If Service.Status = ServiceControllerStatus.StartPending Then
                     Try
-                        SSE.Stop()
+                        Service.Stop()
                     Catch
                     End Try
                 End If
             Catch
-                Dim SDOS As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
-                Dim SEPS As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
-                Installers.AddRange(New System.Configuration.Install.Installer() {SEPS, SDOS})
+                Dim ServiceInstaller As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
+                Dim ProcessInstaller As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
+                Installers.AddRange(New System.Configuration.Install.Installer() {ProcessInstaller, ServiceInstaller})
             End Try
         End Using
     End Sub
@@ -56,30 +56,30 @@ Imports System.Reflection
         Dim ParentPath As String = My.Computer.FileSystem.GetParentPath(Assembly.GetAssembly(GetType(Installer)).Location)
         LiveService.UpdateFile(ParentPath, True)
 
-        Using SSE As New ServiceController With {.ServiceName = ServiceName}
+        Using Service As New ServiceController With {.ServiceName = ServiceName}
             Try
                 ' A start failure is ignored so the install still completes.
-                SSE.Start()
+                Service.Start()
             Catch
             End Try
         End Using
 
         If Environment.Is64BitOperatingSystem Then
-            Dim R64 As RegistryKey = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry64)
-            Using RUR As RegistryKey = R64.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                RUR.SetValue(UIName, String.Format("wscript.exe ""{0}\update.vbs"" ui ""{0}\""", ParentPath))
+            Dim LocalMachine64 As RegistryKey = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry64)
+            Using RunKey As RegistryKey = LocalMachine64.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                RunKey.SetValue(UIName, String.Format("wscript.exe ""{0}\update.vbs"" ui ""{0}\""", ParentPath))
             End Using
 
             Try
-                Using BLR As RegistryKey = R64.CreateSubKey("Software\Quasavel\Live", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
-                    BLR.SetValue("OverlayIcon", String.Format("{0}\OverlayIcon.ico", ParentPath), RegistryValueKind.String)
-                    BLR.SetValue("FileList", String.Format("{0}\FileList.ini", ParentPath), RegistryValueKind.String)
+                Using LiveKey As RegistryKey = LocalMachine64.CreateSubKey("Software\Quasavel\Live", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    LiveKey.SetValue("OverlayIcon", String.Format("{0}\OverlayIcon.ico", ParentPath), RegistryValueKind.String)
+                    LiveKey.SetValue("FileList", String.Format("{0}\FileList.ini", ParentPath), RegistryValueKind.String)
 
                     ' As on 32-bit systems below, an empty or absent Culture parameter clears it.
                     If String.IsNullOrEmpty(Context.Parameters("Culture")) Then
-                        BLR.DeleteValue("Culture", False)
+                        LiveKey.DeleteValue("Culture", False)
                     Else
-                        BLR.SetValue("Culture", Context.Parameters("Culture"), RegistryValueKind.String)
+                        LiveKey.SetValue("Culture", Context.Parameters("Culture"), RegistryValueKind.String)
                     End If
                 End Using
             Catch
@@ -88,21 +88,21 @@ Imports System.Reflection
             Exit Sub
         End If
 
-        Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-            RUR.SetValue(UIName, String.Format("wscript.exe ""{0}\update.vbs"" ui ""{0}\""", ParentPath))
+        Using RunKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+            RunKey.SetValue(UIName, String.Format("wscript.exe ""{0}\update.vbs"" ui ""{0}\""", ParentPath))
         End Using
 
         Try
-            Using BLR As RegistryKey = My.Computer.Registry.LocalMachine.CreateSubKey("Software\Quasavel\Live", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
-                BLR.SetValue("OverlayIcon", String.Format("{0}\OverlayIcon.ico", ParentPath), RegistryValueKind.String)
-                BLR.SetValue("FileList", String.Format("{0}\FileList.ini", ParentPath), RegistryValueKind.String)
+            Using LiveKey As RegistryKey = My.Computer.Registry.LocalMachine.CreateSubKey("Software\Quasavel\Live", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                LiveKey.SetValue("OverlayIcon", String.Format("{0}\OverlayIcon.ico", ParentPath), RegistryValueKind.String)
+                LiveKey.SetValue("FileList", String.Format("{0}\FileList.ini", ParentPath), RegistryValueKind.String)
 
                 ' An empty or absent Culture parameter clears any earlier value; passing False
                 ' makes the delete a no-op when it is missing.
                 If String.IsNullOrEmpty(Context.Parameters("Culture")) Then
-                    BLR.DeleteValue("Culture", False)
+                    LiveKey.DeleteValue("Culture", False)
                 Else
-                    BLR.SetValue("Culture", Context.Parameters("Culture"), RegistryValueKind.String)
+                    LiveKey.SetValue("Culture", Context.Parameters("Culture"), RegistryValueKind.String)
                 End If
             End Using
         Catch
@@ -138,20 +138,20 @@ Imports System.Reflection
         MyBase.OnBeforeRollback(savedState)
 
         Try
-            Using SSE As New ServiceController With {.ServiceName = ServiceName}
+            Using Service As New ServiceController With {.ServiceName = ServiceName}
                 Try
-                    SSE.Stop()
-                    SSE.WaitForStatus(ServiceControllerStatus.Stopped)
+                    Service.Stop()
+                    Service.WaitForStatus(ServiceControllerStatus.Stopped)
                 Catch
                 End Try
             End Using
 
-            For Each UIP As Process In Process.GetProcessesByName("LordaRel")
-                UIP.Kill()
+            For Each UIProcess As Process In Process.GetProcessesByName("LordaRel")
+                UIProcess.Kill()
             Next
 
-            Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                RUR.DeleteValue(UIName, False)
+            Using RunKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                RunKey.DeleteValue(UIName, False)
             End Using
 
             ' The extension is unregistered, RegAsm waited for, while its file is still there.
@@ -182,32 +182,31 @@ Imports System.Reflection
         End Try
 
         Try
-            Dim Path As String = My.Computer.FileSystem.GetParentPath(Assembly.GetAssembly(GetType(Installer)).Location)
             ' Shared flag, set before the teardown so a failure below still keeps
             ' OnBeforeUninstall from running it again.
             Uninstalled = True
 
-            Using SSE As New ServiceController With {.ServiceName = ServiceName}
+            Using Service As New ServiceController With {.ServiceName = ServiceName}
                 Try
-                    SSE.Stop()
-                    SSE.WaitForStatus(ServiceControllerStatus.Stopped)
+                    Service.Stop()
+                    Service.WaitForStatus(ServiceControllerStatus.Stopped)
                 Catch
                 End Try
             End Using
 
             ' Adding the service installers lets the base class process the service
             ' registration after this hook returns.
-            Dim SDOS As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
-            Dim SEPS As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
-            Installers.AddRange(New System.Configuration.Install.Installer() {SEPS, SDOS})
+            Dim ServiceInstaller As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
+            Dim ProcessInstaller As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
+            Installers.AddRange(New System.Configuration.Install.Installer() {ProcessInstaller, ServiceInstaller})
 
             Try
-                For Each UIP As Process In Process.GetProcessesByName("LordaRel")
-                    UIP.Kill()
+                For Each UIProcess As Process In Process.GetProcessesByName("LordaRel")
+                    UIProcess.Kill()
                 Next
 
-                Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                    If RUR IsNot Nothing Then RUR.DeleteValue(UIName, False)
+                Using RunKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                    If RunKey IsNot Nothing Then RunKey.DeleteValue(UIName, False)
                 End Using
             Catch
             End Try
@@ -215,8 +214,8 @@ Imports System.Reflection
             Try
                 ' The service process is killed last in case Stop failed and it is still
                 ' running.
-                For Each SEP As Process In Process.GetProcessesByName("QuasavelLive")
-                    SEP.Kill()
+                For Each LiveProcess As Process In Process.GetProcessesByName("QuasavelLive")
+                    LiveProcess.Kill()
                 Next
             Catch
             End Try
@@ -235,25 +234,25 @@ Imports System.Reflection
 
         ' WaitForStatus has no timeout, so this blocks until the service reports Stopped
         ' unless Stop throws first.
-        Using SSE As New ServiceController With {.ServiceName = ServiceName}
+        Using Service As New ServiceController With {.ServiceName = ServiceName}
             Try
-                SSE.Stop()
-                SSE.WaitForStatus(ServiceControllerStatus.Stopped)
+                Service.Stop()
+                Service.WaitForStatus(ServiceControllerStatus.Stopped)
             Catch
             End Try
         End Using
 
-        Dim SDOS As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
-        Dim SEPS As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
-        Installers.AddRange(New System.Configuration.Install.Installer() {SEPS, SDOS})
+        Dim ServiceInstaller As New ServiceProcess.ServiceInstaller With {.ServiceName = ServiceName, .Description = GetServiceDescription(), .StartType = ServiceProcess.ServiceStartMode.Automatic, .ServicesDependedOn = {"Windows Management Instrumentation"}}
+        Dim ProcessInstaller As New ServiceProcess.ServiceProcessInstaller With {.Account = ServiceProcess.ServiceAccount.LocalSystem, .Username = Nothing, .Password = Nothing}
+        Installers.AddRange(New System.Configuration.Install.Installer() {ProcessInstaller, ServiceInstaller})
 
         Try
-            For Each UIP As Process In Process.GetProcessesByName("LordaRel")
-                UIP.Kill()
+            For Each UIProcess As Process In Process.GetProcessesByName("LordaRel")
+                UIProcess.Kill()
             Next
 
-            Using RUR As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                If RUR IsNot Nothing Then RUR.DeleteValue(UIName, False)
+            Using RunKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                If RunKey IsNot Nothing Then RunKey.DeleteValue(UIName, False)
             End Using
 
             Process.Start(RegAsmPath, String.Format("/silent /nologo /unregister ""{0}\Shell Extension\Quasavel.Shell.Extension.dll"" /codebase", Path))
@@ -261,8 +260,8 @@ Imports System.Reflection
         End Try
 
         Try
-            For Each SEP As Process In Process.GetProcessesByName("QuasavelLive")
-                SEP.Kill()
+            For Each LiveProcess As Process In Process.GetProcessesByName("QuasavelLive")
+                LiveProcess.Kill()
             Next
         Catch
         End Try
@@ -277,13 +276,13 @@ Imports System.Reflection
 
         Try
             If Environment.Is64BitOperatingSystem Then
-                Dim OSR64 As RegistryKey = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry64)
-                Using URK As RegistryKey = OSR64.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                    URK.DeleteValue(UIName)
+                Dim LocalMachine64 As RegistryKey = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry64)
+                Using RunKey As RegistryKey = LocalMachine64.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                    RunKey.DeleteValue(UIName)
                 End Using
             Else
-                Using URK As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
-                    URK.DeleteValue(UIName)
+                Using RunKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
+                    RunKey.DeleteValue(UIName)
                 End Using
             End If
         Catch
@@ -321,8 +320,8 @@ Imports System.Reflection
         Dim Descriptions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Descriptions("zh-tw") = "提供 Quasavel Live 服務。"
 
-        Dim RightDescription As String = String.Empty
-        If Descriptions.TryGetValue(Threading.Thread.CurrentThread.CurrentUICulture.Name, RightDescription) Then Return RightDescription
+        Dim LocalizedDescription As String = String.Empty
+        If Descriptions.TryGetValue(Threading.Thread.CurrentThread.CurrentUICulture.Name, LocalizedDescription) Then Return LocalizedDescription
 
         Return Description
     End Function
