@@ -16,10 +16,10 @@ Partial Public Class FrmAppList
 
         If rectAppList.Contains(_LastMousePosition) Then
             Dim classificationIndex As Integer
-            Dim m As App = GetAppByPoint(_LastMousePosition, , , classificationIndex)
+            Dim previousApp As App = GetAppByPoint(_LastMousePosition, , , classificationIndex)
             ' Repaints the app under the previous pointer position so its hover look is
             ' cleared once the pointer has moved off it.
-            If Not ReferenceEquals(m, MouseOnApp) Then Invalidate(m, classificationIndex)
+            If Not ReferenceEquals(previousApp, MouseOnApp) Then Invalidate(previousApp, classificationIndex)
         End If
 
         If MouseOnApp IsNot Nothing Then
@@ -43,12 +43,12 @@ Partial Public Class FrmAppList
         If _ClassificationList Is Nothing Then Exit Sub
         Dim rowIndex As Integer = -1
         Dim classificationIndex As Integer = -1
-        Dim m As App = GetAppByPoint(_MouseDownPosition)
-        Dim m2 As App = GetAppByPoint(e.Location, rowIndex, , classificationIndex)
+        Dim pressedApp As App = GetAppByPoint(_MouseDownPosition)
+        Dim releasedApp As App = GetAppByPoint(e.Location, rowIndex, , classificationIndex)
         ' A click counts only when press and release hit the same App. If both fall outside
         ' any app, both are Nothing, so SetSelectedApp receives Nothing.
-        If Not ReferenceEquals(m, m2) Then Exit Sub
-        SetSelectedApp(m2, classificationIndex)
+        If Not ReferenceEquals(pressedApp, releasedApp) Then Exit Sub
+        SetSelectedApp(releasedApp, classificationIndex)
         Select Case ShowType
             Case ShowTypes.Customize
             Case ShowTypes.All
@@ -178,7 +178,7 @@ Partial Public Class FrmAppList
                                     ' With letter V, EnglishName Foo and DefaultExecutePath
                                     ' "\bin\foo.exe", the path is "V:\$Apps\Foo\bin\foo.exe".
                                     ' The stored path must therefore begin with a backslash.
-                                    Dim p As Process = Helper.RunProcess(String.Format("{0}:\$Apps\{1}{2}", _VirtualDiskLetter, App.EnglishName, App.DefaultExecutePath), RunAs:=Runas)
+                                    Helper.RunProcess(String.Format("{0}:\$Apps\{1}{2}", _VirtualDiskLetter, App.EnglishName, App.DefaultExecutePath), RunAs:=Runas)
                                 End Sub)
         thRun.Start()
     End Sub
@@ -206,7 +206,7 @@ Partial Public Class FrmAppList
         Cursor = Cursors.AppStarting
         RecordRun(App)
         Dim thRun As New Thread(Sub()
-                                    Dim p As Process = Helper.RunProcess(String.Format("{0}:\$Apps\{1}{2}", _VirtualDiskLetter, App.EnglishName, Shortcut.Path), RunAs:=RunAs)
+                                    Helper.RunProcess(String.Format("{0}:\$Apps\{1}{2}", _VirtualDiskLetter, App.EnglishName, Shortcut.Path), RunAs:=RunAs)
                                 End Sub)
         thRun.Start()
     End Sub
@@ -468,7 +468,6 @@ Partial Public Class FrmAppList
     Private Function GetCommandShareButtonPosition() As Rectangle
         Dim currentApp As App = If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, _SelectedApp, MouseOnApp)
         If currentApp IsNot Nothing Then
-            Dim rectInfoBox As Rectangle = GetInfoBoxPosition()
             Dim rectCommandBar As Rectangle = GetCommandBarPosition()
             Select Case ShowType
                 Case ShowTypes.Customize
