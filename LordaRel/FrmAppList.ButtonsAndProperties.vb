@@ -70,8 +70,8 @@ Partial Public Class FrmAppList
 					' In Customize view the choices are the form's own custom categories; in All
 					' view they come from the channel, limited to active categories whose list is
 					' open.
-					Dim categorys As CustomizeCategory() = _ClassificationList.OfType(Of CustomizeCategory).ToArray()
-					ShowCategorySelector(app, categorys)
+					Dim categories As CustomizeCategory() = _ClassificationList.OfType(Of CustomizeCategory).ToArray()
+					ShowCategorySelector(app, categories)
 				Case ShowTypes.All
 					ShowCategorySelector(app, (From ci In Channel.GetChannel().OnGetAppListCategories(Process.GetCurrentProcess().Id) Where (ci.IsActive AndAlso ci.ListOpen) Select New CustomizeCategory(ci.ID, ci.Caption)).ToArray)
 			End Select
@@ -144,10 +144,9 @@ Partial Public Class FrmAppList
 		' handler checks the same condition.
 		If app IsNot Nothing AndAlso (Not String.IsNullOrEmpty(app.Introduction) OrElse app.ScreenShotList IsNot Nothing) Then
 			Dim position = GetInfoBoxPosition()
-			Dim ClientSize = ClientRectangle
 			' The button is placed 195 px from the client's right edge; at the default 950 px
 			' width that is x = 755.
-			Return New Rectangle(ClientSize.Width - 157 - 38, position.Bottom - 35, MoreButton.Width, MoreButton.Height)
+			Return New Rectangle(ClientRectangle.Width - 157 - 38, position.Bottom - 35, MoreButton.Width, MoreButton.Height)
 		End If
 		Return Nothing
 	End Function
@@ -279,12 +278,12 @@ Partial Public Class FrmAppList
 		End Get
 	End Property
 
-	Private Sub SetMouseOnApp(ByVal value As FrmAppList.App, ByVal MouseOnClassificationIndex As Integer)
+	Private Sub SetMouseOnApp(ByVal value As FrmAppList.App, ByVal ClassificationIndex As Integer)
 		' Unlike SetSelectedApp, nothing is invalidated here; only the info box is flagged for
 		' redraw.
-		If Not Object.ReferenceEquals(_MouseOnApp, value) OrElse _MouseOnClassificationIndex <> MouseOnClassificationIndex Then
+		If Not Object.ReferenceEquals(_MouseOnApp, value) OrElse _MouseOnClassificationIndex <> ClassificationIndex Then
 			_MouseOnApp = value
-			_MouseOnClassificationIndex = MouseOnClassificationIndex
+			_MouseOnClassificationIndex = ClassificationIndex
 			_DrawInfoBox = True
 		End If
 	End Sub
@@ -388,10 +387,10 @@ Partial Public Class FrmAppList
 					' known; once an account is cached it is never checked again here.
 					If (Date.UtcNow - _LastCheckLoginStatusTime).TotalSeconds > 1 Then
 						' The first lookup, while the timestamp is still at its default, runs
-						' ExecuteState on a new thread so painting is not held up; later lookups
+						' LoadLoginState on a new thread so painting is not held up; later lookups
 						' ask the channel synchronously.
 						If _LastCheckLoginStatusTime = Nothing Then
-							Dim t As New Thread(AddressOf ExecuteState)
+							Dim t As New Thread(AddressOf LoadLoginState)
 							t.Start()
 						Else
 							_LoginAccount = Channel.GetChannel().OnGetVirtualDiskAccount(Process.GetCurrentProcess().Id)

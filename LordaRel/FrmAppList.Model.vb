@@ -488,7 +488,7 @@ Partial Public Class FrmAppList
     ''' Asks the service for the signed-in account and the virtual disk's letter, then loads the
     ''' list of the current view. Runs on its own thread.
     ''' </summary>
-    Private Sub ExecuteState()
+    Private Sub LoadLoginState()
         Dim ipcChannel = Channel.GetChannel()
         If ipcChannel Is Nothing Then Return
         _LoginAccount = ipcChannel.OnGetVirtualDiskAccount(Process.GetCurrentProcess().Id)
