@@ -268,7 +268,7 @@ Partial Public Class FrmAppList
                               False))
         _BoxList.Add(New BoxPosition(
                               AddressOf GetCommandBarPosition,
-                              AddressOf DrawCommandBarPosition,
+                              AddressOf DrawCommandBar,
                               False, False,
                               Nothing,
                               Nothing,
@@ -504,13 +504,13 @@ Partial Public Class FrmAppList
         Catch
             list = New AppListCategory() {}
         End Try
-        Dim applist As New Dictionary(Of AppList, App)
+        Dim apps As New Dictionary(Of AppList, App)
         Dim classificationlist = New List(Of ClassificationBase)
         classificationlist.Add(RecentlyAppsCategory)
         classificationlist.Add(AllAppsCategory)
         ' The same dictionary is handed to every category, so they all share one AppList-to-App
         ' map. The built-in categories always come first, recent before all.
-        classificationlist.AddRange(Array.ConvertAll(list, Function(Category) New CustomizeCategory(Category, applist)))
+        classificationlist.AddRange(Array.ConvertAll(list, Function(Category) New CustomizeCategory(Category, apps)))
         Try
             ' The list is built on this worker thread, and the form is only touched inside
             ' BeginInvoke, which runs on the UI thread. BeginInvoke throws if the window handle no
@@ -558,11 +558,11 @@ Partial Public Class FrmAppList
         Catch
             list = New AppSystemCategory() {}
         End Try
-        Dim applist As New Dictionary(Of AppList, App)
+        Dim apps As New Dictionary(Of AppList, App)
         ' Shared by every SystemCategory built below, together with the app map.
-        Dim classificationlist As New Dictionary(Of AppListCategory, CustomizeCategory)
+        Dim customizeCategories As New Dictionary(Of AppListCategory, CustomizeCategory)
         ' An empty reply gives an empty list here, leaving just the two built-in categories.
-        Dim systemclassificationlist = New List(Of SystemCategory)(Array.ConvertAll(list, Function(Category) New SystemCategory(Category, applist, classificationlist)))
+        Dim systemclassificationlist = New List(Of SystemCategory)(Array.ConvertAll(list, Function(Category) New SystemCategory(Category, apps, customizeCategories)))
 
         ' Runs the UI updates on the form's thread, then stops the progress timer that was started
         ' before the worker began. BeginInvoke throws once the window handle is gone, when the form
@@ -601,31 +601,31 @@ Partial Public Class FrmAppList
         ' IDs of the custom categories the app already belongs to. Those are left out of the
         ' selector, which only offers the others, each as (ID, local name, background image file
         ' name, unchecked).
-        Dim SelectedGuidList = New HashSet(Of Guid)(App.CustomizeCategories.Select(Function(t) t.ID))
-        Using CategorySelector As New FrmAppListCategorySelector(CustomizeClassificationList.Where(Function(category) Not SelectedGuidList.Contains(category.ID)).Select(Function(category) Tuple.Create(category.ID, category.LocalName, category.BackgroundImageFileName, False)).ToArray())
+        Dim heldCategoryIds = New HashSet(Of Guid)(App.CustomizeCategories.Select(Function(t) t.ID))
+        Using CategorySelector As New FrmAppListCategorySelector(CustomizeClassificationList.Where(Function(category) Not heldCategoryIds.Contains(category.ID)).Select(Function(category) Tuple.Create(category.ID, category.LocalName, category.BackgroundImageFileName, False)).ToArray())
             If CategorySelector.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Dim ipcChannel = Channel.GetChannel
                 ' Keyed by category ID. ToDictionary throws if the dialog returns the same ID
                 ' twice.
-                Dim checkdic = CategorySelector.SelectedCategories.ToDictionary(Of Guid)(Function(t) t.Item1)
+                Dim checkedCategories = CategorySelector.SelectedCategories.ToDictionary(Of Guid)(Function(t) t.Item1)
                 ' Removes the app, by English name, from every current category whose ID the
                 ' dialog did not return.
-                For Each categoty In App.CustomizeCategories
-                    If checkdic.ContainsKey(categoty.ID) = False Then
-                        categoty.RemoveApps(App.EnglishName)
+                For Each category In App.CustomizeCategories
+                    If checkedCategories.ContainsKey(category.ID) = False Then
+                        category.RemoveApps(App.EnglishName)
                     End If
                 Next
                 ' Rebuilds the app's category list from the custom categories whose IDs it held
                 ' when the dialog opened. The newly picked ones are appended below.
                 App.CustomizeCategories.Clear()
-                App.CustomizeCategories.AddRange(CustomizeClassificationList.Where(Function(category) SelectedGuidList.Contains(category.ID)))
+                App.CustomizeCategories.AddRange(CustomizeClassificationList.Where(Function(category) heldCategoryIds.Contains(category.ID)))
                 ' The category lists and the service's category list are only updated when at
                 ' least one category was picked.
-                If checkdic.Count > 0 Then
+                If checkedCategories.Count > 0 Then
                     ' The listed category of each returned ID; a fresh CustomizeCategory is built
                     ' only from a (ID, name, image file) tuple the list lacks.
-                    Dim selectedcategory = checkdic.Values.Select(Function(t) If(CustomizeClassificationList.FirstOrDefault(Function(category) category.ID = t.Item1), New CustomizeCategory(t.Item1, t.Item2, t.Item3))).ToArray
-                    App.CustomizeCategories.AddRange(selectedcategory)
+                    Dim selectedCategories = checkedCategories.Values.Select(Function(t) If(CustomizeClassificationList.FirstOrDefault(Function(category) category.ID = t.Item1), New CustomizeCategory(t.Item1, t.Item2, t.Item3))).ToArray
+                    App.CustomizeCategories.AddRange(selectedCategories)
                     ' In the custom view the on-screen classification list is replaced. In the
                     ' system view only the list sent to the service grows.
                     If ShowType = ShowTypes.Customize Then
@@ -633,14 +633,14 @@ Partial Public Class FrmAppList
                         ' Inserts the categories it does not hold yet just before the last entry, so
                         ' with four entries they land at index 3 and the former last entry moves to
                         ' the end. The list must hold at least one entry or InsertRange throws.
-                        list.InsertRange(list.Count - 1, selectedcategory.Where(Function(category) Not list.Contains(category)))
+                        list.InsertRange(list.Count - 1, selectedCategories.Where(Function(category) Not list.Contains(category)))
                         _ClassificationList = list.ToArray
                         ' The parameter is passed ByVal, so this reassignment only changes the
                         ' array sent to the service below. The caller's array is left as it was.
                         CustomizeClassificationList = list.OfType(Of CustomizeCategory) _
                             .ToArray
                     Else
-                        CustomizeClassificationList = CustomizeClassificationList.Union(selectedcategory).ToArray
+                        CustomizeClassificationList = CustomizeClassificationList.Union(selectedCategories).ToArray
                     End If
                     ' Sends the whole custom category list, not just the new entries.
                     ipcChannel.OnUpdateAppListCategories(
@@ -660,10 +660,10 @@ Partial Public Class FrmAppList
                 ' Adds the app, stamped with the current UTC time, to each of its categories that
                 ' does not already hold an app with the same English name. The name match is
                 ' ordinal and case-sensitive.
-                For Each t In App.CustomizeCategories
+                For Each category In App.CustomizeCategories
 
-                    If t.Apps.Any(Function(g) String.Equals(g.EnglishName, App.EnglishName)) = False Then
-                        t.AddApps(New Tuple(Of App, Date)(App, Date.UtcNow))
+                    If category.Apps.Any(Function(held) String.Equals(held.EnglishName, App.EnglishName)) = False Then
+                        category.AddApps(New Tuple(Of App, Date)(App, Date.UtcNow))
                     End If
 
                 Next

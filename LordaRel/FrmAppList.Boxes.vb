@@ -586,7 +586,7 @@ Partial Public Class FrmAppList
     ''' <summary>
     ''' A line over the buttons, drawn while the bar has an app to act on.
     ''' </summary>
-    Private Sub DrawCommandBarPosition(ByVal g As Graphics, ByVal Position As Rectangle, ByVal ClipRectangle As Rectangle)
+    Private Sub DrawCommandBar(ByVal g As Graphics, ByVal Position As Rectangle, ByVal ClipRectangle As Rectangle)
         If If(MouseOnClassificationIndex = -1 OrElse MouseOnApp Is Nothing, SelectedApp, MouseOnApp) Is Nothing Then Exit Sub
         g.DrawLine(New Pen(Color.FromArgb(220, 221, 221)), Position.X + 50, Position.Y, Position.Right, Position.Y)
     End Sub
