@@ -282,7 +282,7 @@ Public Class ContextMenuExtension
     ''' Called during COM registration. A failure is thrown on, so RegAsm reports it.
     ''' </summary>
     <ComRegisterFunction()>
-    Private Shared Sub RegisterServer(str1 As String)
+    Private Shared Sub RegisterServer(ClassKey As String)
         Try
             Dim KeyName As String = Nothing, shellExKeyGuid As String
             Dim vAttributes As Object() = GetType(ContextMenuExtension).GetCustomAttributes(GetType(DisplayNameAttribute), False)
@@ -385,7 +385,7 @@ Public Class ContextMenuExtension
     ''' Unlike RegisterServer, a missing attribute here throws out of unregistration.
     ''' </summary>
     <ComUnregisterFunction()>
-    Private Shared Sub UnregisterServer(str1 As String)
+    Private Shared Sub UnregisterServer(ClassKey As String)
         Dim KeyName As String = Nothing, shellExKeyGuid As String
         Dim vAttributes As Object() = GetType(ContextMenuExtension).GetCustomAttributes(GetType(DisplayNameAttribute), False)
         If vAttributes.Length = 1 Then

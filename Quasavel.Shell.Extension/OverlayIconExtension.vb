@@ -44,7 +44,7 @@ Public Class OverlayIconExtension
 
 
     <ComRegisterFunction()>
-    Private Shared Sub RegisterServer(ByVal str1 As String)
+    Private Shared Sub RegisterServer(ByVal ClassKey As String)
         Try
             Dim displayName As String = Nothing
             Dim objs As Object() = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
@@ -73,7 +73,7 @@ Public Class OverlayIconExtension
     End Sub
 
     <ComUnregisterFunction()>
-    Private Shared Sub UnregisterServer(ByVal str1 As String)
+    Private Shared Sub UnregisterServer(ByVal ClassKey As String)
         Dim displayName As String = Nothing
         Dim objs As Object() = GetType(OverlayIconExtension).GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
         If objs.Length = 1 Then

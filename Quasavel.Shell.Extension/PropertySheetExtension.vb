@@ -77,7 +77,7 @@ Public Class PropertySheetExtension
     End Function
 
     <ComRegisterFunction()>
-    Private Shared Sub RegisterServer(ByVal str1 As String)
+    Private Shared Sub RegisterServer(ByVal ClassKey As String)
         Try
             Dim displayName As String = Nothing
             Dim objs As Object() = GetType(PropertySheetExtension).GetCustomAttributes(GetType(DisplayNameAttribute), False)
@@ -171,7 +171,7 @@ Public Class PropertySheetExtension
     End Sub
 
     <ComUnregisterFunction()>
-    Private Shared Sub UnregisterServer(ByVal str1 As String)
+    Private Shared Sub UnregisterServer(ByVal ClassKey As String)
         Dim displayName As String = Nothing
         Dim objs As Object() = GetType(PropertySheetExtension).GetCustomAttributes(GetType(System.ComponentModel.DisplayNameAttribute), False)
         If objs.Length = 1 Then
