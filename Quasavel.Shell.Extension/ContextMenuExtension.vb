@@ -25,7 +25,7 @@ Public Class ContextMenuExtension
     ''' Drawn once in Initialize. QueryContextMenu takes a fresh HBITMAP from it each time the
     ''' menu is built.
     ''' </summary>
-    Private ReadOnly bmp As New Bitmap(16, 16, Imaging.PixelFormat.Format24bppRgb)
+    Private ReadOnly QuasavelBmp As New Bitmap(16, 16, Imaging.PixelFormat.Format24bppRgb)
     Private Shared ReadOnly _Quasavel16Image As Object
     Private ReadOnly CheckBmp As New Bitmap(16, 16, Imaging.PixelFormat.Format24bppRgb)
     Private Shared ReadOnly _EnableImage As Object = LiveResources.Resources.Enable
@@ -104,8 +104,8 @@ Public Class ContextMenuExtension
                                 End Try
                                 Return
                             End If
-                            Using PathSelector As New FrmNewSharing(Paths)
-                                PathSelector.ShowDialog()
+                            Using NewSharingDialog As New FrmNewSharing(Paths)
+                                NewSharingDialog.ShowDialog()
                             End Using
                             Return
                         End If
@@ -213,41 +213,41 @@ Public Class ContextMenuExtension
                     ' The menu is added only for fixed drives that pass IsQuasavelDrive. Other
                     ' drive types fall through and add nothing.
                     If Info.IsQuasavelDrive Then
-                        Dim Bitmaps As Object = bmp.GetHbitmap
-                        Dim Bitamps1 As Object = CheckBmp.GetHbitmap
-                        Dim Bitmaps2 As Object = SettingBmp.GetHbitmap
-                        _HBitmaps.AddRange(New IntPtr() {Bitmaps, Bitamps1, Bitmaps2})
+                        Dim QuasavelHBitmap As Object = QuasavelBmp.GetHbitmap
+                        Dim CheckHBitmap As Object = CheckBmp.GetHbitmap
+                        Dim SettingHBitmap As Object = SettingBmp.GetHbitmap
+                        _HBitmaps.AddRange(New IntPtr() {QuasavelHBitmap, CheckHBitmap, SettingHBitmap})
 
                         Dim hSubMenu As HMenu = CreatePopupMenu()
 
                         User32.InsertMenu(parentMenu, iMenu, MF.SEPARATOR Or MF.BYPOSITION, New IntPtr(idCmdFirst), Nothing)
 
-                        Dim SubMenuItemInfo As New MENUITEMINFO
-                        SubMenuItemInfo.cbSize = CUInt(Marshal.SizeOf(SubMenuItemInfo))
-                        SubMenuItemInfo.fMask = MIIM.TYPE Or MIIM.CHECKMARKS Or MIIM.ID Or MIIM.STATE
-                        SubMenuItemInfo.wID = idCmdFirst + ContextMenuItem.DevelopModeItem
-                        SubMenuItemInfo.fType = 0
-                        SubMenuItemInfo.dwTypeData = LiveResources.ShellExtension.ContextMenuDevelopMode
+                        Dim DevelopModeItemInfo As New MENUITEMINFO
+                        DevelopModeItemInfo.cbSize = CUInt(Marshal.SizeOf(DevelopModeItemInfo))
+                        DevelopModeItemInfo.fMask = MIIM.TYPE Or MIIM.CHECKMARKS Or MIIM.ID Or MIIM.STATE
+                        DevelopModeItemInfo.wID = idCmdFirst + ContextMenuItem.DevelopModeItem
+                        DevelopModeItemInfo.fType = 0
+                        DevelopModeItemInfo.dwTypeData = LiveResources.ShellExtension.ContextMenuDevelopMode
                         ' The check mark follows whether a "$Test" folder exists at the drive
                         ' root. For drive "X:\" that is "X:\$Test". InvokeCommand checks the
                         ' same folder to decide which way to toggle.
-                        SubMenuItemInfo.fState = 0 Or If(Directory.Exists(String.Format("{0}$Test", Info.Name)), MFS.CHECKED, 0)
+                        DevelopModeItemInfo.fState = 0 Or If(Directory.Exists(String.Format("{0}$Test", Info.Name)), MFS.CHECKED, 0)
                         ' The enable image shows only while checked. Options uses one bitmap
                         ' for both states, so its icon always shows.
-                        SubMenuItemInfo.hbmpChecked = If(Bitamps1 Is Nothing, IntPtr.Zero, Bitamps1)
-                        SubMenuItemInfo.hbmpUnchecked = IntPtr.Zero
-                        User32.InsertMenuItem(hSubMenu, 1, MF.BYPOSITION, SubMenuItemInfo)
+                        DevelopModeItemInfo.hbmpChecked = If(CheckHBitmap Is Nothing, IntPtr.Zero, CheckHBitmap)
+                        DevelopModeItemInfo.hbmpUnchecked = IntPtr.Zero
+                        User32.InsertMenuItem(hSubMenu, 1, MF.BYPOSITION, DevelopModeItemInfo)
 
-                        Dim SubMenuItemInfo1 As New MENUITEMINFO
-                        SubMenuItemInfo1.cbSize = CUInt(Marshal.SizeOf(SubMenuItemInfo1))
-                        SubMenuItemInfo1.fMask = MIIM.TYPE Or MIIM.CHECKMARKS Or MIIM.ID Or MIIM.STATE
-                        SubMenuItemInfo1.wID = idCmdFirst + ContextMenuItem.SettingItem
-                        SubMenuItemInfo1.fType = 0
-                        SubMenuItemInfo1.dwTypeData = LiveResources.ShellExtension.ContextMenuOptions
-                        SubMenuItemInfo1.fState = 0
-                        SubMenuItemInfo1.hbmpChecked = If(Bitmaps2 Is Nothing, IntPtr.Zero, Bitmaps2)
-                        SubMenuItemInfo1.hbmpUnchecked = If(Bitmaps2 Is Nothing, IntPtr.Zero, Bitmaps2)
-                        User32.InsertMenuItem(hSubMenu, 2, MF.BYPOSITION, SubMenuItemInfo1)
+                        Dim SettingItemInfo As New MENUITEMINFO
+                        SettingItemInfo.cbSize = CUInt(Marshal.SizeOf(SettingItemInfo))
+                        SettingItemInfo.fMask = MIIM.TYPE Or MIIM.CHECKMARKS Or MIIM.ID Or MIIM.STATE
+                        SettingItemInfo.wID = idCmdFirst + ContextMenuItem.SettingItem
+                        SettingItemInfo.fType = 0
+                        SettingItemInfo.dwTypeData = LiveResources.ShellExtension.ContextMenuOptions
+                        SettingItemInfo.fState = 0
+                        SettingItemInfo.hbmpChecked = If(SettingHBitmap Is Nothing, IntPtr.Zero, SettingHBitmap)
+                        SettingItemInfo.hbmpUnchecked = If(SettingHBitmap Is Nothing, IntPtr.Zero, SettingHBitmap)
+                        User32.InsertMenuItem(hSubMenu, 2, MF.BYPOSITION, SettingItemInfo)
 
                         Dim mii = New MENUITEMINFO()
                         mii.cbSize = CUInt(Marshal.SizeOf(mii))
@@ -255,8 +255,8 @@ Public Class ContextMenuExtension
                         mii.fType = 0
                         mii.dwTypeData = LiveResources.ShellExtension.ContextMenuLiveMenu
                         mii.fState = 0
-                        mii.hbmpChecked = If(Bitmaps Is Nothing, IntPtr.Zero, Bitmaps)
-                        mii.hbmpUnchecked = If(Bitmaps Is Nothing, IntPtr.Zero, Bitmaps)
+                        mii.hbmpChecked = If(QuasavelHBitmap Is Nothing, IntPtr.Zero, QuasavelHBitmap)
+                        mii.hbmpUnchecked = If(QuasavelHBitmap Is Nothing, IntPtr.Zero, QuasavelHBitmap)
                         mii.hSubMenu = hSubMenu
                         ' Positions assume the inserts above already ran: separator at iMenu,
                         ' submenu at iMenu + 1, closing separator at iMenu + 2.
@@ -429,7 +429,7 @@ Public Class ContextMenuExtension
     ''' Transparent icon pixels then match the menu.
     ''' </summary>
     Protected Overrides Sub Initialize()
-        Using g As Graphics = Graphics.FromImage(bmp)
+        Using g As Graphics = Graphics.FromImage(QuasavelBmp)
             g.Clear(SystemColors.Menu)
             ' The source images are Shared across instances, and a GDI+ image must not be
             ' drawn from two threads at once.
