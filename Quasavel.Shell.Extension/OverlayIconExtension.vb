@@ -13,12 +13,12 @@ Public Class OverlayIconExtension
 
     Function GetOverlayInfo(ByVal pwszIconFile As System.IntPtr, ByVal cchMax As Integer, ByRef pIndex As Integer, ByRef pdwFlags As ISIOI) As HRESULT Implements IShellOverlayIdentifier.GetOverlayInfo
 
-        Dim s As String = Environment.RegistryInfo(Environment.RegistryInfoType.NetworkPath)
+        Dim iconFile As String = Environment.RegistryInfo(Environment.RegistryInfoType.NetworkPath)
         ' cchMax counts UTF-16 characters, so the buffer is two bytes per character; it starts
         ' zeroed, so the bytes after the path terminate the string.
-        Dim iconPath As Byte() = New Byte(cchMax * 2 - 1) {}
-        Encoding.Unicode.GetBytes(s, 0, s.Length, iconPath, 0)
-        System.Runtime.InteropServices.Marshal.Copy(iconPath, 0, pwszIconFile, iconPath.Length)
+        Dim bytes As Byte() = New Byte(cchMax * 2 - 1) {}
+        Encoding.Unicode.GetBytes(iconFile, 0, iconFile.Length, bytes, 0)
+        System.Runtime.InteropServices.Marshal.Copy(bytes, 0, pwszIconFile, bytes.Length)
 
         ' Index 0 picks the first icon in the file named above.
         pIndex = 0
