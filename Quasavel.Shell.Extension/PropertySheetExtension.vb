@@ -18,7 +18,7 @@ Public Class PropertySheetExtension
 
     End Sub
 
-    Public Function AddPages(ByVal a As IntPtr, ByVal lParam As IntPtr) As Win32.HRESULT Implements IShellPropSheetExt.AddPages
+    Public Function AddPages(ByVal pfnAddPage As IntPtr, ByVal lParam As IntPtr) As Win32.HRESULT Implements IShellPropSheetExt.AddPages
 
         ' Any exception is swallowed and S_OK returned, so the sheet still opens, just without
         ' this page.
@@ -56,13 +56,12 @@ Public Class PropertySheetExtension
                 End If
 
                 ' The page title is the Product attribute of the entry assembly.
-                Dim tmp = Control.GetPropSheetPage(System.Reflection.Assembly.GetEntryAssembly.GetAttribute(Of AssemblyProductAttribute).Product)
-                Dim PathPtr As IntPtr = Win32.ComCtl32.CreatePropertySheetPage(tmp)
+                Dim hPage As IntPtr = Win32.ComCtl32.CreatePropertySheetPage(Control.GetPropSheetPage(System.Reflection.Assembly.GetEntryAssembly.GetAttribute(Of AssemblyProductAttribute).Product))
 
                 ' The shell passes its add-page callback as a raw pointer; lParam must be handed
                 ' back unchanged.
-                Dim addPage As FNADDPROPSHEETPAGE = DirectCast(Marshal.GetDelegateForFunctionPointer(a, GetType(FNADDPROPSHEETPAGE)), FNADDPROPSHEETPAGE)
-                addPage(PathPtr, lParam)
+                Dim addPage As FNADDPROPSHEETPAGE = DirectCast(Marshal.GetDelegateForFunctionPointer(pfnAddPage, GetType(FNADDPROPSHEETPAGE)), FNADDPROPSHEETPAGE)
+                addPage(hPage, lParam)
 
             End If
         Catch ex As Exception
@@ -71,7 +70,7 @@ Public Class PropertySheetExtension
         Return HRESULT.S_OK
     End Function
 
-    Public Function ReplacePage(ByVal uPageId As UInteger, ByVal a As IntPtr, ByVal lParam As IntPtr) As Win32.HRESULT Implements IShellPropSheetExt.ReplacePage
+    Public Function ReplacePage(ByVal uPageId As UInteger, ByVal pfnReplaceWith As IntPtr, ByVal lParam As IntPtr) As Win32.HRESULT Implements IShellPropSheetExt.ReplacePage
         ' No page is replaced; S_OK is returned whatever uPageId is.
         Return HRESULT.S_OK
     End Function
