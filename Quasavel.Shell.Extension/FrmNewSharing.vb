@@ -25,14 +25,14 @@ Public Class FrmNewSharing
     ''' </summary>
     Private Function GetSpaceInfo(ByVal Node As TreeNode) As Object
         If Node Is Nothing Then Return Nothing
-        Dim FirstNode As TreeNode = Node
-        Dim SecondNode As TreeNode = Nothing
-        While FirstNode.Parent IsNot Nothing
-            SecondNode = FirstNode
-            FirstNode = FirstNode.Parent
+        Dim RootNode As TreeNode = Node
+        Dim SpaceNode As TreeNode = Nothing
+        While RootNode.Parent IsNot Nothing
+            SpaceNode = RootNode
+            RootNode = RootNode.Parent
         End While
-        If SecondNode Is Nothing Then Return Nothing
-        Return New SpaceInfo(FirstNode.Text, SecondNode.Text)
+        If SpaceNode Is Nothing Then Return Nothing
+        Return New SpaceInfo(RootNode.Text, SpaceNode.Text)
     End Function
     Public ReadOnly Property Paths() As String()
         Get
@@ -105,13 +105,13 @@ Public Class FrmNewSharing
         imgs.Images.Add(My.Resources.Resources.Folderclosed)
         PathTreeView.BeginUpdate()
         PathTreeView.ImageList = imgs
-        ' Roots are keyed by the user name in ParentNode(1), so several spaces of one user share
-        ' one root; each space node is keyed and labelled by ParentNode(4).
-        For Each ParentNode() As Object In ChannelHelper.GetCanAddSharingFolder(Paths)
-            If PathTreeView.Nodes.Item(DirectCast(ParentNode(1), String)) Is Nothing Then
-                PathTreeView.Nodes.Add(ParentNode(1), ParentNode(1), 0).Expand()
+        ' Roots are keyed by the user name in SpaceFolder(1), so several spaces of one user share
+        ' one root; each space node is keyed and labelled by SpaceFolder(4).
+        For Each SpaceFolder() As Object In ChannelHelper.GetCanAddSharingFolder(Paths)
+            If PathTreeView.Nodes.Item(DirectCast(SpaceFolder(1), String)) Is Nothing Then
+                PathTreeView.Nodes.Add(SpaceFolder(1), SpaceFolder(1), 0).Expand()
             End If
-            AddFolder(ParentNode, PathTreeView.Nodes.Item(DirectCast(ParentNode(1), String)).Nodes.Add(ParentNode(4), ParentNode(4), 1, 1))
+            AddFolder(SpaceFolder, PathTreeView.Nodes.Item(DirectCast(SpaceFolder(1), String)).Nodes.Add(SpaceFolder(4), SpaceFolder(4), 1, 1))
         Next
         If PathTreeView.Nodes.Count = 0 Then
             ' A placeholder root stops the tree from looking empty; GetSpaceInfo gives Nothing for
@@ -156,7 +156,7 @@ Public Class FrmNewSharing
     End Sub
 
     Private Sub CreateFolderButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CreateFolderButton.Click
-        Dim Guid As Guid = Nothing
+        Dim NewFolderId As Guid = Nothing
         Dim NewName As String
         Dim count As Integer
         If PathTreeView.SelectedNode Is Nothing Then
@@ -170,21 +170,21 @@ Public Class FrmNewSharing
         End If
         NewName = ShellExtension.NewFolder
         Dim ResultState As IPCCore.Channel.CreateNewFolderEventArgs.ResultType = _
-            ChannelHelper.CreateNewFolder(Info.UserName, Info.SpaceName, PathTreeView.SelectedNode.Tag, NewName, Guid)
+            ChannelHelper.CreateNewFolder(Info.UserName, Info.SpaceName, PathTreeView.SelectedNode.Tag, NewName, NewFolderId)
         ' After a name clash the name becomes NewFolder (1), NewFolder (2) and so on until the
         ' channel stops reporting a repeat.
         count = 1
         While ResultState = IPCCore.Channel.CreateNewFolderEventArgs.ResultType.FolderNameReapet
             NewName = String.Format("{0} ({1})", ShellExtension.NewFolder, count)
-            ResultState = ChannelHelper.CreateNewFolder(Info.UserName, Info.SpaceName, PathTreeView.SelectedNode.Tag, NewName, Guid)
+            ResultState = ChannelHelper.CreateNewFolder(Info.UserName, Info.SpaceName, PathTreeView.SelectedNode.Tag, NewName, NewFolderId)
             count += 1
         End While
         Select Case ResultState
             Case IPCCore.Channel.CreateNewFolderEventArgs.ResultType.Success
                 Dim NewNode As TreeNode = PathTreeView.SelectedNode.Nodes.Add(NewName)
-                ' The new node's Tag takes Guid, as AddFolder does for ids, so later create,
+                ' The new node's Tag takes NewFolderId, as AddFolder does for ids, so later create,
                 ' rename and share calls address the new folder.
-                NewNode.Tag = Guid
+                NewNode.Tag = NewFolderId
                 PathTreeView.SelectedNode.Expand()
                 ' Selecting the new node makes it the target of the next create or share.
                 PathTreeView.SelectedNode = NewNode
