@@ -2,10 +2,10 @@ Public Class FrmRemoveSharing
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         Try
             If MsgBox(My.Resources.ShellExtension.ConfirmRemoveSharing, MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Dim Info As ListViewItem
-                For Each Info In RemoveSharingListView.Items
-                    If Info.Checked Then
-                        ChannelHelper.RemoveSharing(Info.Text, Info.SubItems(1).Text, Info.SubItems(2).Text)
+                Dim Item As ListViewItem
+                For Each Item In RemoveSharingListView.Items
+                    If Item.Checked Then
+                        ChannelHelper.RemoveSharing(Item.Text, Item.SubItems(1).Text, Item.SubItems(2).Text)
                     End If
                 Next
                 Close()
@@ -33,15 +33,15 @@ Public Class FrmRemoveSharing
         ColumnHeader3.Text = My.Resources.ShellExtension.Space
         ColumnHeader4.Text = My.Resources.ShellExtension.SharingPath
         Me.Text = My.Resources.ShellExtension.RemoveSharing
-        Dim i As ListViewItem
+        Dim Item As ListViewItem
         For Each info As ChannelHelper.RemovableSharingPathInfo In Infos
-            i = New ListViewItem(New String() {info.Path, info.UserName, info.Space, info.SharePath})
+            Item = New ListViewItem(New String() {info.Path, info.UserName, info.Space, info.SharePath})
             If info.Removable Then
-                i.Checked = True
+                Item.Checked = True
             Else
-                i.ForeColor = Color.Gray
+                Item.ForeColor = Color.Gray
             End If
-            RemoveSharingListView.Items.Add(i)
+            RemoveSharingListView.Items.Add(Item)
         Next
     End Sub
 End Class
