@@ -4,11 +4,9 @@ Imports System.Drawing.Design
 Imports System.Runtime.InteropServices
 
 Imports Quasavel.Win32
-Imports Quasavel.Win32.Kernel32
 Imports Quasavel.Win32.GDI32
 Imports Quasavel.Win32.User32
 Imports Quasavel.Win32.Shell32
-Imports Quasavel.Win32.SafeHandle
 Imports Quasavel.Web
 Imports LiveResources = Quasavel.Shell.Extension.My.Resources
 Imports System.ComponentModel

@@ -1,5 +1,3 @@
-Imports Quasavel.IPC.ChannelHelper
-Imports Quasavel.Live.Resource
 Imports Quasavel.Web
 
 Public Class FilesPropertySheetControl

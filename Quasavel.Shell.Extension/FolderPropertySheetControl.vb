@@ -1,7 +1,3 @@
-Imports Quasavel.IPC.ChannelHelper
-
-Imports Quasavel.Live.Resource
-
 Public Class FolderPropertySheetControl
     Private Sub New()
         ' 這個呼叫是 Windows Form 設計工具所需的。
