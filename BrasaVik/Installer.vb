@@ -2,7 +2,6 @@ Imports System.ComponentModel
 Imports System.Configuration.Install
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Threading
-Imports Quasavel.IPC
 Imports Microsoft.Win32
 Imports System.ServiceProcess
 Imports System.Runtime.InteropServices

@@ -1,7 +1,6 @@
 Imports System.ServiceModel
 Imports System.ServiceModel.Description
 Imports System.IO
-Imports Quasavel.IPC
 Imports System.Xml.Serialization
 
 ''' <summary>

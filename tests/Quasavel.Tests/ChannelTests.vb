@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Threading
 Imports Xunit
 Imports Quasavel.IPCCore
-Imports Quasavel.IPC
 Imports Quasavel.Shell.Extension
 
 ''' <summary>
