@@ -86,15 +86,15 @@ Public Class OpenWithList
                     ' kept only when WithUnknownApp is set.
                     If App IsNot Nothing AndAlso
                         (WithUnknownApp OrElse App.Command IsNot Nothing OrElse App.DDE IsNot Nothing) Then
-                        Dim ReadOnlyApp As App = Nothing
+                        Dim ExistingApp As App = Nothing
                         ' Matching is by display name only and ignores case. Different executables
                         ' with the same name end up as one entry, and all apps with an empty name
                         ' share the "" key.
-                        If Dic.TryGetValue(App.FriendlyAppName, ReadOnlyApp) Then
+                        If Dic.TryGetValue(App.FriendlyAppName, ExistingApp) Then
                             For Each Item As KeyValuePair(Of String, App.ProgId) In App.ProgIds
                                 ' A later ProgId with the same name replaces the earlier one on
                                 ' the kept App.
-                                ReadOnlyApp.ProgIds(Item.Key) = Item.Value
+                                ExistingApp.ProgIds(Item.Key) = Item.Value
                             Next
                         Else
                             Dic(App.FriendlyAppName) = App
@@ -119,7 +119,7 @@ Public Class OpenWithList
         Private Shared Function ClearApp(Apps As IEnumerable(Of App)) As IEnumerable(Of App)
             Dim Dic As New Dictionary(Of String, App)(StringComparer.OrdinalIgnoreCase)
             For Each App As App In Apps
-                Dim ReadOnlyApp As App = Nothing
+                Dim ExistingApp As App = Nothing
                 ' Key layout is "exe|args|ddeCommand|application|topic|ifexec". A missing Command
                 ' or DDE contributes only separators, so apps without either share one key.
                 Dim Key As String = String.Format("{0}|{1}",
@@ -127,7 +127,7 @@ Public Class OpenWithList
                                                      String.Format("{0}|{1}", App.Command.ExecutablePath, App.Command.Command)),
                                                   If(App.DDE Is Nothing, "|||", String.Format("{0}|{1}|{2}|{3}",
                                                                                               App.DDE.Command, App.DDE.Application, App.DDE.Topic, App.DDE.Ifexec)))
-                If Not Dic.TryGetValue(Key, ReadOnlyApp) OrElse Not ReadOnlyApp.HasFriendlyName Then
+                If Not Dic.TryGetValue(Key, ExistingApp) OrElse Not ExistingApp.HasFriendlyName Then
                     Dic(Key) = App
                 End If
             Next
@@ -171,17 +171,16 @@ Public Class OpenWithList
         ''' result is {"y.exe", "x.exe"}. The key passed in is disposed here.
         ''' </summary>
         Private Shared Function RegistryEnumMRU(rk As RegistryKey) As List(Of String)
-            Dim Arr As New List(Of String)
+            Dim Entries As New List(Of String)
             Using rk
-                Dim OpenwithList As String = rk.GetValue(Of String)("MRUList")
-                If Not String.IsNullOrWhiteSpace(OpenwithList) Then
-                    Dim iLen As Integer = OpenwithList.Length
-                    For i As Integer = 0 To iLen - 1
-                        Arr.Add(rk.GetValue(Of String)(OpenwithList.Substring(i, 1)))
+                Dim MRUList As String = rk.GetValue(Of String)("MRUList")
+                If Not String.IsNullOrWhiteSpace(MRUList) Then
+                    For i As Integer = 0 To MRUList.Length - 1
+                        Entries.Add(rk.GetValue(Of String)(MRUList.Substring(i, 1)))
                     Next
                 End If
             End Using
-            Return Arr
+            Return Entries
         End Function
 
         Private ReadOnly _AppForExt As App()
@@ -276,7 +275,7 @@ Public Class OpenWithList
         ''' any verb. Returns Nothing when no verb has a non-blank command.
         ''' </summary>
         Private Shared Function GetAppFromShell(rkApp As RegistryKey, ProgId As String) As App
-            Dim ReadOnlyApp As App = Nothing
+            Dim ChosenApp As App = Nothing
             Dim FriendlyTypeName As String = rkApp.GetValue(Of String)(Nothing)
             Dim AppDefaultIcon As Helper.ResourcePath = Nothing
             Using rkDefaultIcon As RegistryKey = RegistryOpenSubKey(rkApp, "DefaultIcon")
@@ -403,31 +402,31 @@ Public Class OpenWithList
                 Next
 
                 For Each MustAction As String In NeedActions
-                    ' TryGetValue leaves ReadOnlyApp Nothing on a miss, so the later fallbacks can
+                    ' TryGetValue leaves ChosenApp Nothing on a miss, so the later fallbacks can
                     ' test for Nothing.
-                    If AppFromShell.TryGetValue(MustAction, ReadOnlyApp) Then
+                    If AppFromShell.TryGetValue(MustAction, ChosenApp) Then
                         Exit For
                     End If
                 Next
 
-                If ReadOnlyApp Is Nothing Then
+                If ChosenApp Is Nothing Then
                     Dim VerbDefault As String = rkShell.GetValue(Of String)(Nothing)
                     If Not String.IsNullOrWhiteSpace(VerbDefault) Then
                         ' The default value may list several verbs separated by commas. The first
                         ' one that has an App wins.
                         For Each Verb As String In VerbDefault.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
-                            If AppFromShell.TryGetValue(Verb, ReadOnlyApp) Then
+                            If AppFromShell.TryGetValue(Verb, ChosenApp) Then
                                 Exit For
                             End If
                         Next
                     End If
                 End If
 
-                If ReadOnlyApp Is Nothing Then
-                    ReadOnlyApp = AppFromShell.Values.FirstOrDefault
+                If ChosenApp Is Nothing Then
+                    ChosenApp = AppFromShell.Values.FirstOrDefault
                 End If
             End Using
-            Return ReadOnlyApp
+            Return ChosenApp
         End Function
 
         ''' <summary>
@@ -437,8 +436,8 @@ Public Class OpenWithList
         Private Function ReadFromRegisteredApplications(ext As String, hklm As RegistryKey) As List(Of App)
             Dim Result As New List(Of App)
             Using SOFTWARE_RegisteredApplications As RegistryKey = hklm.OpenSubKey("SOFTWARE\RegisteredApplications")
-                For Each rvFileAssociations As String In RegistryEnumValueNames(SOFTWARE_RegisteredApplications)
-                    Dim AppRegPath As String = SOFTWARE_RegisteredApplications.GetValue(Of String)(rvFileAssociations)
+                For Each RegisteredAppName As String In RegistryEnumValueNames(SOFTWARE_RegisteredApplications)
+                    Dim AppRegPath As String = SOFTWARE_RegisteredApplications.GetValue(Of String)(RegisteredAppName)
                     Dim Progid As String = ExtensionGetFileAssociation(ext, hklm, AppRegPath)
                     If Not String.IsNullOrWhiteSpace(Progid) Then
                         Using hkcr As RegistryKey = OpenBaseKey(RegistryHive.ClassesRoot)
@@ -631,14 +630,14 @@ Public Class OpenWithList
             Dim AppForExt As Dictionary(Of String, App) =
                 CurrentOpenWithListView.AppForExt.ToDictionary(Function(App) App.FriendlyAppName, StringComparer.OrdinalIgnoreCase)
             For Each App As App In RegistryView32OpenWithListView.AppForExt
-                Dim ReadOnlyApp As App = Nothing
+                Dim ExistingApp As App = Nothing
                 ' A 32-bit entry replaces the 64-bit one of the same name only when the 64-bit one
                 ' has no DDE or has empty arguments. DDE is only set alongside a Command, so
                 ' Command is set in the second test. 32-bit apps with a name not in the 64-bit
                 ' list are not added.
-                If AppForExt.TryGetValue(App.FriendlyAppName, ReadOnlyApp) AndAlso
-                    (ReadOnlyApp.DDE Is Nothing OrElse
-                    String.IsNullOrWhiteSpace(ReadOnlyApp.Command.Command)) Then
+                If AppForExt.TryGetValue(App.FriendlyAppName, ExistingApp) AndAlso
+                    (ExistingApp.DDE Is Nothing OrElse
+                    String.IsNullOrWhiteSpace(ExistingApp.Command.Command)) Then
                     AppForExt(App.FriendlyAppName) = App
                 End If
             Next
@@ -649,10 +648,10 @@ Public Class OpenWithList
                 CurrentOpenWithListView.OtherApps.GroupBy(Function(App) App.FriendlyAppName, StringComparer.OrdinalIgnoreCase).
                 ToDictionary(Function(Group) Group.Key, Function(Group) Group.First, StringComparer.OrdinalIgnoreCase)
             For Each App As App In RegistryView32OpenWithListView.OtherApps
-                Dim ReadOnlyApp As App = Nothing
-                If OtherApps.TryGetValue(App.FriendlyAppName, ReadOnlyApp) AndAlso
-                    (ReadOnlyApp.DDE Is Nothing OrElse
-                    String.IsNullOrWhiteSpace(ReadOnlyApp.Command.Command)) Then
+                Dim ExistingApp As App = Nothing
+                If OtherApps.TryGetValue(App.FriendlyAppName, ExistingApp) AndAlso
+                    (ExistingApp.DDE Is Nothing OrElse
+                    String.IsNullOrWhiteSpace(ExistingApp.Command.Command)) Then
                     OtherApps(App.FriendlyAppName) = App
                 End If
             Next
@@ -696,34 +695,34 @@ Public Class OpenWithList
         ''' </summary>
         Public Sub New(CmdLine As String)
             Dim iCmdLineIndex As Integer
-            Dim parts1 As Tuple(Of String, String) =
+            Dim Parts As Tuple(Of String, String) =
                 ReadCommandLineToken(cmdline:=CmdLine, startPos:=0, lastPos:=iCmdLineIndex)
 
             ' rundll32 lines are parsed again past the host executable. WOW64 is set when the host
             ' path contains "SysWow64" (any case).
-            If parts1.Item1.IndexOf("rundll32.exe", StringComparison.OrdinalIgnoreCase) <> -1 Then
-                _WOW64 = If(parts1.Item1.IndexOf("SysWow64",
+            If Parts.Item1.IndexOf("rundll32.exe", StringComparison.OrdinalIgnoreCase) <> -1 Then
+                _WOW64 = If(Parts.Item1.IndexOf("SysWow64",
                                                  StringComparison.OrdinalIgnoreCase) = -1, False, True)
                 ' Steps past the character that ended the first token (its closing quote or space)
                 ' before reading the DLL token.
                 iCmdLineIndex += 1
-                parts1 = ReadCommandLineToken(cmdline:=CmdLine, startPos:=iCmdLineIndex, lastPos:=iCmdLineIndex)
+                Parts = ReadCommandLineToken(cmdline:=CmdLine, startPos:=iCmdLineIndex, lastPos:=iCmdLineIndex)
                 ' Splits only at the first comma. For a second token of "x.dll,Entry",
                 ' ExecutablePath gets "x.dll" and Command gets "Entry".
-                If parts1.Item1.Contains(",") Then
-                    Dim parts2() As String = parts1.Item1.Split({","c}, 2, StringSplitOptions.None)
-                    parts1 = New Tuple(Of String, String)(parts2(0), parts2(1))
-                ElseIf parts1.Item2.StartsWith(",") Then
+                If Parts.Item1.Contains(",") Then
+                    Dim DllAndEntry() As String = Parts.Item1.Split({","c}, 2, StringSplitOptions.None)
+                    Parts = New Tuple(Of String, String)(DllAndEntry(0), DllAndEntry(1))
+                ElseIf Parts.Item2.StartsWith(",") Then
                     ' A quoted DLL ends at its closing quote, so the comma starts the rest: for
                     ' """x.dll"",Entry" Command gets "Entry" as well.
-                    parts1 = New Tuple(Of String, String)(parts1.Item1, parts1.Item2.Substring(1))
+                    Parts = New Tuple(Of String, String)(Parts.Item1, Parts.Item2.Substring(1))
                 End If
 
                 _UseRunDll = True
             End If
 
-            _ExecutablePath = parts1.Item1
-            _Command = parts1.Item2.Trim
+            _ExecutablePath = Parts.Item1
+            _Command = Parts.Item2.Trim
         End Sub
         ''' <summary>
         ''' Takes both parts as given, with no parsing. WOW64 and UseRunDll stay False.
@@ -848,7 +847,7 @@ Public Class OpenWithList
         ''' Explorer is notified at the end.
         ''' </summary>
         Public Sub SetDefault(Ext As String)
-            Dim ws As Boolean = True
+            Dim WriteUserChoice As Boolean = True
 
             ' The first ProgIds entry is used. When there is none, this App's command is
             ' registered under Applications\<exe file name>, so Command must not be Nothing on
@@ -880,7 +879,7 @@ Public Class OpenWithList
                         ' or already one of this code's own progids. Any other progid is left
                         ' alone, and UserChoice is used instead.
                         If String.IsNullOrWhiteSpace(Id) OrElse Id.StartsWith("Quasavel.AssocFile", StringComparison.OrdinalIgnoreCase) Then
-                            ws = False
+                            WriteUserChoice = False
 
                             ' For ".txt" this gives "Quasavel.AssocFile.txt".
                             Id = String.Format("Quasavel.AssocFile{0}", Ext)
@@ -932,8 +931,7 @@ Public Class OpenWithList
 
                                 ' OpenWithList is a letter-keyed MRU. Each value a..z holds an
                                 ' executable name, and MRUList holds the letters newest first.
-                                Dim Chars = "abcdefghijklmnopqrstuvwxyz"
-                                For Each ch As Char In Chars
+                                For Each ch As Char In "abcdefghijklmnopqrstuvwxyz"
                                     Dim Value = rkOpenWithList.GetValue(Of String)(ch)
 
                                     ' Takes the first empty letter and puts it at the front of
@@ -961,10 +959,10 @@ Public Class OpenWithList
                         End If
 
 
-                        ' ws is True only when HKCU\Software\Classes\<ext> already names some
+                        ' WriteUserChoice is True only when HKCU\Software\Classes\<ext> already names some
                         ' other progid. In that case the choice is written to UserChoice. When
                         ' this code's own progid was written above, UserChoice is left alone.
-                        If ws Then
+                        If WriteUserChoice Then
                             Dim FileExtsSubKeyNames As HashSet(Of String) = New HashSet(Of String)(rk.GetSubKeyNames, StringComparer.OrdinalIgnoreCase)
 
                             If FileExtsSubKeyNames.Contains("UserChoice") Then
@@ -1054,8 +1052,8 @@ Public Class OpenWithList
                         End Using
                     End If
                     If Not String.IsNullOrWhiteSpace(App.DDE.Ifexec) Then
-                        Using rkID = rkverbDDE.CreateSubKey("ifexec", RegistryKeyPermissionCheck.ReadWriteSubTree)
-                            rkID.SetValue(Nothing, App.DDE.Ifexec)
+                        Using rkIfexec = rkverbDDE.CreateSubKey("ifexec", RegistryKeyPermissionCheck.ReadWriteSubTree)
+                            rkIfexec.SetValue(Nothing, App.DDE.Ifexec)
                         End Using
                     End If
                 End Using
@@ -1129,13 +1127,13 @@ Public Class OpenWithList
     ''' </summary>
     Private Sub New(ext As String)
         _ext = ext
-        Using HKEY_CURRENT_USER As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts")
+        Using rkFileExts As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts")
 
-            Using HKEY_CURRENT_USER_SUBKEY As RegistryKey = HKEY_CURRENT_USER.OpenSubKey(ext)
-                If HKEY_CURRENT_USER_SUBKEY IsNot Nothing Then
-                    Using KEY_USER_CHOICE As RegistryKey = HKEY_CURRENT_USER_SUBKEY.OpenSubKey("UserChoice")
-                        If KEY_USER_CHOICE IsNot Nothing Then
-                            _UserChoiceProgid = KEY_USER_CHOICE.GetValue("Progid")
+            Using rkFileExtsExt As RegistryKey = rkFileExts.OpenSubKey(ext)
+                If rkFileExtsExt IsNot Nothing Then
+                    Using rkUserChoice As RegistryKey = rkFileExtsExt.OpenSubKey("UserChoice")
+                        If rkUserChoice IsNot Nothing Then
+                            _UserChoiceProgid = rkUserChoice.GetValue("Progid")
                         End If
                     End Using
                 End If
@@ -1249,9 +1247,9 @@ Public Class OpenWithList
     Public ReadOnly Property DefaultApp As App
         Get
             If _UserChoiceProgid IsNot Nothing Then
-                For Each AppT In _AppForExt
-                    If AppT.ProgIds.ContainsKey(_UserChoiceProgid) Then
-                        Return AppT
+                For Each App In _AppForExt
+                    If App.ProgIds.ContainsKey(_UserChoiceProgid) Then
+                        Return App
                     End If
                 Next
             End If
