@@ -12,14 +12,14 @@ Public Class FrmOpenWith
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click, AppListView.DoubleClick
         If AppListView.SelectedItems.Count > 0 Then
-            Dim Command As OpenWithList.App = DirectCast(AppListView.SelectedItems.Item(0).Tag, OpenWithList.App)
+            Dim App As OpenWithList.App = DirectCast(AppListView.SelectedItems.Item(0).Tag, OpenWithList.App)
             Dim ProcessInfo As ProcessStartInfo
-            If Command.Command.UseRunDll Then
+            If App.Command.UseRunDll Then
                 ' rundll32 takes the quoted DLL path, a comma, then the entry parameter with no
                 ' space between them.
-                ProcessInfo = New ProcessStartInfo(Environment.ExpandEnvironmentVariables("%SystemRoot%\system32\rundll32.exe"), String.Format("""{0}"",{1}", Command.Command.ExecutablePath, Command.Command.Command))
+                ProcessInfo = New ProcessStartInfo(Environment.ExpandEnvironmentVariables("%SystemRoot%\system32\rundll32.exe"), String.Format("""{0}"",{1}", App.Command.ExecutablePath, App.Command.Command))
             Else
-                ProcessInfo = New ProcessStartInfo(Command.Command.ExecutablePath, Command.Command.Command)
+                ProcessInfo = New ProcessStartInfo(App.Command.ExecutablePath, App.Command.Command)
             End If
             ' Strips %2, %3 and so on, stepping up until the first number not present. With "%1 %2
             ' %4", %2 is removed and the loop stops at %3, so %4 stays. This runs before the file
@@ -38,17 +38,17 @@ Public Class FrmOpenWith
             Dim Opener As New Thread(
                 Sub()
                     Try
-                        If Command.DDE IsNot Nothing Then
-                            Dim Com As String = Command.DDE.Command
+                        If App.DDE IsNot Nothing Then
+                            Dim DDECommand As String = App.DDE.Command
                             i = 2
-                            Do While Com.Contains(String.Format("%{0}", i))
-                                Com = Com.Replace(String.Format("%{0}", i), String.Empty)
+                            Do While DDECommand.Contains(String.Format("%{0}", i))
+                                DDECommand = DDECommand.Replace(String.Format("%{0}", i), String.Empty)
                                 i += 1
                             Loop
                             ' The DDE command gets the bare path, not quoted as on the command
                             ' line, after %2 and on are stripped.
-                            Com = Com.Replace("%1", String.Format("{0}", _FilePath))
-                            If Not Helper.OpenFileDDE(ProcessInfo, Com, Command.DDE.Application, Command.DDE.Topic, Command.DDE.Ifexec) Then
+                            DDECommand = DDECommand.Replace("%1", _FilePath)
+                            If Not Helper.OpenFileDDE(ProcessInfo, DDECommand, App.DDE.Application, App.DDE.Topic, App.DDE.Ifexec) Then
                                 MsgBox(Resource.My.Resources.UI.OpenFileFailed, MsgBoxStyle.Information)
                             End If
                         Else
@@ -68,7 +68,7 @@ Public Class FrmOpenWith
             ' The extension passed includes the leading dot. The box is enabled only when the path
             ' has an extension.
             If AlwaysUseCheckBox.Checked Then
-                Command.SetDefault(Path.GetExtension(_FilePath))
+                App.SetDefault(Path.GetExtension(_FilePath))
             End If
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
@@ -148,20 +148,20 @@ Public Class FrmOpenWith
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(F, D, L) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(F, D, L)), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(FilePath, DriveLetter, List) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(FilePath, DriveLetter, List)), _FilePath, Channel.OnGetVirtualDiskDriveLetter(), Cache)
         Else
             Do Until Me.IsHandleCreated
                 Thread.Sleep(50)
             Loop
             ' Without the service there is no virtual disk, so no drive letter marks Quasavel apps.
-            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(F, D, L) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(F, D, L)), _FilePath, Nothing, Cache)
+            BeginInvoke(New Action(Of String, Char, IPCCore.Channel.OpenWithApp()())(Sub(FilePath, DriveLetter, List) If AllApp = ShowAllAppCheckBox.Checked Then UpdateList(FilePath, DriveLetter, List)), _FilePath, Nothing, Cache)
         End If
     End Sub
 
     Private Sub UpdateList(ByVal FilePath As String, ByVal DriveLetter As Char, ByVal List As IPCCore.Channel.OpenWithApp()())
         ProgressBar.Visible = False
         AppListView.Items.Clear()
-        Dim Lst As OpenWithList = OpenWithList.GetOpenWithList(Path.GetExtension(FilePath), False)
+        Dim LocalList As OpenWithList = OpenWithList.GetOpenWithList(Path.GetExtension(FilePath), False)
         ' Matches paths under <drive>:\$Apps or <drive>:\$Test on the virtual disk, for example
         ' "M:\$Test\...".
         Dim QuasavelApp As New Regex(String.Format("^{0}:\\\$(Apps|Test)", DriveLetter), RegexOptions.IgnoreCase)
@@ -175,28 +175,28 @@ Public Class FrmOpenWith
                 Dim j As Integer = i
                 AppListView.Items.AddRange(
                     Array.ConvertAll(List(i),
-                        Function(T As IPCCore.Channel.OpenWithApp) As ListViewItem
-                            Dim FriendlyAppName As String = If(String.IsNullOrWhiteSpace(T.Description), System.IO.Path.GetFileName(T.ExecutablePath), T.Description)
+                        Function(ServiceApp As IPCCore.Channel.OpenWithApp) As ListViewItem
+                            Dim FriendlyAppName As String = If(String.IsNullOrWhiteSpace(ServiceApp.Description), System.IO.Path.GetFileName(ServiceApp.ExecutablePath), ServiceApp.Description)
                             ' The icon is keyed by friendly name, and the item finds its image by
                             ' that same key.
-                            IconImageList.Images.Add(FriendlyAppName, New Bitmap(New MemoryStream(T.Icon)))
-                            Dim App As New ListViewItem({FriendlyAppName, T.CompanyName, "Quasavel App"}, FriendlyAppName, AppListView.Groups(j))
-                            App.Tag = New OpenWithList.App(
-                                New OpenWithList.App.ProgId(String.Empty, String.Empty, T.FileDescription),
+                            IconImageList.Images.Add(FriendlyAppName, New Bitmap(New MemoryStream(ServiceApp.Icon)))
+                            Dim Item As New ListViewItem({FriendlyAppName, ServiceApp.CompanyName, "Quasavel App"}, FriendlyAppName, AppListView.Groups(j))
+                            Item.Tag = New OpenWithList.App(
+                                New OpenWithList.App.ProgId(String.Empty, String.Empty, ServiceApp.FileDescription),
                                 FriendlyAppName,
-                                T.CompanyName,
-                                New OpenWithList.Command(String.Format("{0}{1}{2}", ProgramPath, T.AppName, T.ExecutablePath), T.Command),
-                                If(T.DDEExec Is Nothing, Nothing, New OpenWithList.DDEExec(T.DDEExec.Command, T.DDEExec.Application, T.DDEExec.Topic, T.DDEExec.Ifexec)),
-                                If(T.DefaultIcon Is Nothing, Nothing, New Helper.ResourcePath(String.Format("{0}{1}{2}", ProgramPath, T.AppName, T.DefaultIcon.IconPath), T.DefaultIcon.Index)),
+                                ServiceApp.CompanyName,
+                                New OpenWithList.Command(String.Format("{0}{1}{2}", ProgramPath, ServiceApp.AppName, ServiceApp.ExecutablePath), ServiceApp.Command),
+                                If(ServiceApp.DDEExec Is Nothing, Nothing, New OpenWithList.DDEExec(ServiceApp.DDEExec.Command, ServiceApp.DDEExec.Application, ServiceApp.DDEExec.Topic, ServiceApp.DDEExec.Ifexec)),
+                                If(ServiceApp.DefaultIcon Is Nothing, Nothing, New Helper.ResourcePath(String.Format("{0}{1}{2}", ProgramPath, ServiceApp.AppName, ServiceApp.DefaultIcon.IconPath), ServiceApp.DefaultIcon.Index)),
                                 False)
-                            Return App
+                            Return Item
                         End Function
                     )
                 )
             Next
         End If
         AppListView.Items.AddRange(
-            Array.ConvertAll(Lst.AppForExt,
+            Array.ConvertAll(LocalList.AppForExt,
                 Function(App As OpenWithList.App) As ListViewItem
                     IconImageList.Images.Add(App.FriendlyAppName, System.Drawing.Icon.ExtractAssociatedIcon(GetPath(App.Command)))
                     Dim item As New ListViewItem({App.FriendlyAppName, App.CompanyName, If(QuasavelApp.IsMatch(App.Command.ExecutablePath), Resource.My.Resources.UI.QuasavelApp, Resource.My.Resources.UI.LocalApp)}, App.FriendlyAppName, AppListView.Groups(0))
@@ -206,7 +206,7 @@ Public Class FrmOpenWith
             )
         )
         AppListView.Items.AddRange(
-            Array.ConvertAll(Lst.OtherApps,
+            Array.ConvertAll(LocalList.OtherApps,
                 Function(App As OpenWithList.App) As ListViewItem
                     IconImageList.Images.Add(App.FriendlyAppName, System.Drawing.Icon.ExtractAssociatedIcon(GetPath(App.Command)))
                     Dim item As New ListViewItem({App.FriendlyAppName, App.CompanyName, If(App.Command.ExecutablePath.StartsWith(ProgramPath, StringComparison.OrdinalIgnoreCase), Resource.My.Resources.UI.QuasavelApp, Resource.My.Resources.UI.LocalApp)}, App.FriendlyAppName, AppListView.Groups(1))
@@ -223,18 +223,18 @@ Public Class FrmOpenWith
     ''' returned.
     ''' </summary>
     Private Function GetPath(ByVal Command As OpenWithList.Command) As String
-        Dim _Path As String = Command.ExecutablePath
-        If Not System.IO.File.Exists(Environment.ExpandEnvironmentVariables(_Path)) Then
+        Dim Result As String = Command.ExecutablePath
+        If Not System.IO.File.Exists(Environment.ExpandEnvironmentVariables(Result)) Then
             For Each Path As String In Command.Paths
                 If System.IO.File.Exists(Path) Then
-                    _Path = Path
+                    Result = Path
                     Exit For
                 End If
             Next
         Else
-            _Path = Environment.ExpandEnvironmentVariables(_Path)
+            Result = Environment.ExpandEnvironmentVariables(Result)
         End If
-        Return _Path
+        Return Result
     End Function
 
     Private Sub AppListView_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles AppListView.SelectedIndexChanged
@@ -271,11 +271,11 @@ Public Class FrmOpenWith
                 FriendlyAppName = Ver.FileDescription
             End If
             IconImageList.Images.Add(FriendlyAppName, Icon.ExtractAssociatedIcon(OpenFileDialog.FileName))
-            Dim App As New ListViewItem(New String() {FriendlyAppName, If(Ver Is Nothing, String.Empty, Ver.CompanyName)}, FriendlyAppName, AppListView.Groups(1))
+            Dim Item As New ListViewItem(New String() {FriendlyAppName, If(Ver Is Nothing, String.Empty, Ver.CompanyName)}, FriendlyAppName, AppListView.Groups(1))
             ' A browsed program gets the command "%1", so it receives only the quoted file path.
-            App.Tag = New OpenWithList.App(New OpenWithList.App.ProgId(String.Empty, String.Empty, String.Empty), FriendlyAppName, If(Ver Is Nothing, String.Empty, Ver.CompanyName), New OpenWithList.Command(OpenFileDialog.FileName, """%1"""), Nothing, Nothing, False)
-            AppListView.Items.Add(App)
-            App.Selected = True
+            Item.Tag = New OpenWithList.App(New OpenWithList.App.ProgId(String.Empty, String.Empty, String.Empty), FriendlyAppName, If(Ver Is Nothing, String.Empty, Ver.CompanyName), New OpenWithList.Command(OpenFileDialog.FileName, """%1"""), Nothing, Nothing, False)
+            AppListView.Items.Add(Item)
+            Item.Selected = True
         End If
     End Sub
 End Class
