@@ -96,11 +96,11 @@ Public Class FrmAppFlowData
         ' per-path totals. It is kept beside the app groups, so an app named like it keeps its own.
         Dim AllGroup As New KeyValuePair(Of String, List(Of App.FlowData))(My.Resources.UI.All, TotalPathFlowDataDic.Select(Function(Traffic) New App.FlowData(Traffic.Key, Traffic.Value(0), Traffic.Value(1), Traffic.Value(2), Traffic.Value(3))).ToList)
         Dim AppList As App() = Array.ConvertAll(AppAndExeDic.Concat({AllGroup}).ToArray, Function(Data)
-                                                                          Dim MySortFlowDatas As App.FlowData() = Data.Value.ToArray
+                                                                          Dim FlowDatas As App.FlowData() = Data.Value.ToArray
                                                                           ' Sorts the flow records in parallel with their path
                                                                           ' keys, so each group lists its executables by path.
-                                                                          Array.Sort(MySortFlowDatas.Select(Function(D) D.ExecutablePath).ToArray, MySortFlowDatas)
-                                                                          Return New App(Data.Key, MySortFlowDatas)
+                                                                          Array.Sort(FlowDatas.Select(Function(D) D.ExecutablePath).ToArray, FlowDatas)
+                                                                          Return New App(Data.Key, FlowDatas)
                                                                       End Function)
         ' Sorting on the upper-cased name keeps the app order independent of letter case.
         Array.Sort(AppList.Select(Function(Data) Data.AppName.ToUpper).ToArray, AppList)

@@ -75,7 +75,6 @@ Public Class FrmAppListOrganizeCategories
 
     Private Sub MoveBottomButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MoveBottomButton.Click
         Dim curItem = CategoryListBox.SelectedItem
-        Dim curIndex = CategoryListBox.SelectedIndex
         CategoryListBox.Items.Remove(curItem)
         CategoryListBox.Items.Add(curItem)
         CategoryListBox.SelectedItem = curItem

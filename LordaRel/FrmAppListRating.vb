@@ -81,7 +81,7 @@ Public Class FrmAppListRating
         Score = Score
     End Sub
 
-    Private Sub StarPictureBox5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StarPictureBox1.Click, StarPictureBox2.Click, StarPictureBox3.Click, StarPictureBox4.Click, StarPictureBox5.Click
+    Private Sub StarPictureBox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StarPictureBox1.Click, StarPictureBox2.Click, StarPictureBox3.Click, StarPictureBox4.Click, StarPictureBox5.Click
         ' Every star's Tag must convert to Integer.
         Score = CType(CType(sender, PictureBox).Tag, Integer)
     End Sub

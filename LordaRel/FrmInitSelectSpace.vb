@@ -61,25 +61,25 @@ Public Class FrmInitSelectSpace
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        Dim movreq As Boolean = False
+        Dim MoveRequested As Boolean = False
         If MsgBox(String.Format(My.Resources.UI.ConfirmTransform, Me.SpaceListBox.SelectedItem), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             Try
-                Dim c As Channel = Channel.GetChannel
+                Dim ServiceChannel As Channel = Channel.GetChannel
                 ' A return of 1 moves the whole machine without asking. Any other value lets the
                 ' user choose: Yes for the machine, No for this computer only, or Cancel for no
                 ' move.
-                Dim re As Integer = c.OnGetMachineComputers(ProcessId, Me.SpaceListBox.SelectedItem)
-                If re = 1 Then
-                    c.OnMoveMachine(ProcessId, Me.SpaceListBox.SelectedItem)
-                    movreq = True
+                Dim MachineComputers As Integer = ServiceChannel.OnGetMachineComputers(ProcessId, Me.SpaceListBox.SelectedItem)
+                If MachineComputers = 1 Then
+                    ServiceChannel.OnMoveMachine(ProcessId, Me.SpaceListBox.SelectedItem)
+                    MoveRequested = True
                 Else
                     Select Case MsgBox(My.Resources.UI.ConfirmTransformAllSpace, MsgBoxStyle.YesNoCancel)
                         Case MsgBoxResult.Yes
-                            c.OnMoveMachine(ProcessId, Me.SpaceListBox.SelectedItem)
-                            movreq = True
+                            ServiceChannel.OnMoveMachine(ProcessId, Me.SpaceListBox.SelectedItem)
+                            MoveRequested = True
                         Case MsgBoxResult.No
-                            c.OnMoveComputer(ProcessId, Me.SpaceListBox.SelectedItem)
-                            movreq = True
+                            ServiceChannel.OnMoveComputer(ProcessId, Me.SpaceListBox.SelectedItem)
+                            MoveRequested = True
                     End Select
                 End If
             Catch ex As Exception
@@ -88,7 +88,7 @@ Public Class FrmInitSelectSpace
             End Try
         End If
 
-        If movreq Then
+        If MoveRequested Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
         Else

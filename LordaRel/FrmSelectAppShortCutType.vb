@@ -15,11 +15,11 @@ Public Class FrmSelectAppShortCutType
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
         ' Asked once, before sign-in, so the retry reuses the answer.
         Dim isStartWithWindows = [Module].MsgBox(My.Resources.UI.StartWithWindows, MsgBoxStyle.YesNo) = MsgBoxResult.Yes
-        Dim shareType As AppListType
+        Dim listType As AppListType
         If UsingNetworkSetting Then
-            shareType = AppListType.ServerList
+            listType = AppListType.ServerList
         Else
-            shareType = AppListType.LocalList
+            listType = AppListType.LocalList
         End If
         Dim pid = Process.GetCurrentProcess().Id
 
@@ -27,15 +27,15 @@ Public Class FrmSelectAppShortCutType
             Dim ipcChannel = GetChannel()
 
             Try
-                ipcChannel.OnVirtualDiskLogin(pid, isStartWithWindows, shareType)
+                ipcChannel.OnVirtualDiskLogin(pid, isStartWithWindows, listType)
 
             Catch ex As UnauthorizedAccessException
                 ' Access refused: show the web login and, only if it returns OK, retry the sign-in
                 ' once; an exception from the retry reaches the outer handler. A cancelled login
                 ' returns, leaving the dialog open as other failures do.
-                Using shortCutTypeFrm As New FrmWebLogin()
-                    If shortCutTypeFrm.ShowDialog() = DialogResult.OK Then
-                        ipcChannel.OnVirtualDiskLogin(pid, isStartWithWindows, shareType)
+                Using frmLogin As New FrmWebLogin()
+                    If frmLogin.ShowDialog() = DialogResult.OK Then
+                        ipcChannel.OnVirtualDiskLogin(pid, isStartWithWindows, listType)
                     Else
                         Return
                     End If

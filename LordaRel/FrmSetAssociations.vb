@@ -21,7 +21,7 @@ Public Class FrmSetAssociations
             'Else get the icon from the index
             Try
                 ' A missing index means the first icon in the file.
-                Using Icon As Icon = Helper.ExtractIcon(Path, If(Index.HasValue, Index, CType(0, Integer)))
+                Using Icon As Icon = Helper.ExtractIcon(Path, If(Index.HasValue, Index, 0))
                     Bmp = Icon.ToBitmap(16)
                 End Using
             Catch
@@ -202,9 +202,9 @@ Public Class FrmSetAssociations
                 ' The paths are "<drive>:\$Apps\<AppName>" with ExecutablePath or IconPath
                 ' appended directly, so both must begin with their own separator. For example,
                 ' "P", "Foo" and "\foo.exe" give "P:\$Apps\Foo\foo.exe".
-                Dim Openwith As New OpenWithList.App(New OpenWithList.App.ProgId(String.Empty, String.Empty, Ext.App.FileDescription), String.Empty, Ext.App.CompanyName, New OpenWithList.Command(String.Format("{0}:\$Apps\{1}{2}", DriveLetter, Ext.App.AppName, Ext.App.ExecutablePath), Ext.App.Command), If(Ext.App.DDEExec Is Nothing, Nothing, New OpenWithList.DDEExec(Ext.App.DDEExec.Command, Ext.App.DDEExec.Application, Ext.App.DDEExec.Topic, Ext.App.DDEExec.Ifexec)), If(Ext.App.DefaultIcon Is Nothing, Nothing, New Win32.Helper.ResourcePath(String.Format("{0}:\$Apps\{1}{2}", DriveLetter, Ext.App.AppName, Ext.App.DefaultIcon.IconPath), Ext.App.DefaultIcon.Index)), False)
+                Dim App As New OpenWithList.App(New OpenWithList.App.ProgId(String.Empty, String.Empty, Ext.App.FileDescription), String.Empty, Ext.App.CompanyName, New OpenWithList.Command(String.Format("{0}:\$Apps\{1}{2}", DriveLetter, Ext.App.AppName, Ext.App.ExecutablePath), Ext.App.Command), If(Ext.App.DDEExec Is Nothing, Nothing, New OpenWithList.DDEExec(Ext.App.DDEExec.Command, Ext.App.DDEExec.Application, Ext.App.DDEExec.Topic, Ext.App.DDEExec.Ifexec)), If(Ext.App.DefaultIcon Is Nothing, Nothing, New Win32.Helper.ResourcePath(String.Format("{0}:\$Apps\{1}{2}", DriveLetter, Ext.App.AppName, Ext.App.DefaultIcon.IconPath), Ext.App.DefaultIcon.Index)), False)
                 ' Item.Text carries the leading dot, for example ".txt".
-                Openwith.SetDefault(Item.Text)
+                App.SetDefault(Item.Text)
             End If
         Next
     End Sub

@@ -76,7 +76,7 @@ Public Class FrmVirtualDiskDownloadCache
                 ' TimeSpan counts 100-nanosecond ticks, so seconds are multiplied by 10,000,000.
                 ' For example, 50,000,000 bytes left at 1,000,000 bytes per second gives 50 s, or
                 ' 500,000,000 ticks. The hours count whole days too, so 26 hours show as 26:00:00.
-                Dim RemainTime As TimeSpan = New TimeSpan(CLng((Length - Position) / Speed * 10000000.0R))
+                Dim RemainTime As TimeSpan = New TimeSpan(CLng((Length - Position) / Speed * TimeSpan.TicksPerSecond))
                 Item.SubItems(5).Text = String.Format("{0:00}:{1:00}:{2:00}", Int(RemainTime.TotalHours), RemainTime.Minutes, RemainTime.Seconds)
             End If
         Else

@@ -21,8 +21,8 @@ Public Class FrmWebLogin
     ''' otherwise it stays open.
     ''' </summary>
     Public Sub SetAuthorize(ByVal Data As String)
-        Dim Cn As Channel = Channel.GetChannel()
-        If Cn.OnUILogin(Process.GetCurrentProcess().Id, _RSA.Decrypt(Convert.HexStringToByteArray(Data), True)) Then
+        Dim ServiceChannel As Channel = Channel.GetChannel()
+        If ServiceChannel.OnUILogin(Process.GetCurrentProcess().Id, _RSA.Decrypt(Convert.HexStringToByteArray(Data), True)) Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
         End If
@@ -31,7 +31,7 @@ Public Class FrmWebLogin
     ''' Uri.ToString returns an unescaped form, which would decode the nested return URL;
     ''' OriginalString keeps its %-escapes intact.
     ''' </summary>
-    Private Class MyUri
+    Private Class OriginalStringUri
         Inherits Uri
         Public Sub New(ByVal UriString As String)
             MyBase.New(UriString)
@@ -51,7 +51,7 @@ Public Class FrmWebLogin
             Marshal.SizeOf(GetType(Integer)))
         WebBrowser.ObjectForScripting = Me
         ' Each extra header line must end with CRLF.
-        WebBrowser.Navigate(New MyUri(LoginUrl), _
+        WebBrowser.Navigate(New OriginalStringUri(LoginUrl), _
             String.Empty, _
             Nothing, _
             "X-Agent: LordaRel" & vbCrLf _
@@ -133,8 +133,8 @@ Public Class FrmWebLogin
     End Sub
     Private Shared Sub ShowLogin(ByVal ResultObj As Object)
         Dim Result As Object() = ResultObj
-        Using Fm As New FrmWebLogin()
-            Result(0) = Fm.ShowDialog()
+        Using LoginForm As New FrmWebLogin()
+            Result(0) = LoginForm.ShowDialog()
         End Using
     End Sub
     ''' <summary>
@@ -143,10 +143,10 @@ Public Class FrmWebLogin
     ''' </summary>
     Public Shared Function Login() As Boolean
         Dim Result As Object() = {Nothing}
-        Dim Th As New Thread(AddressOf ShowLogin)
-        Th.SetApartmentState(ApartmentState.STA)
-        Th.Start(Result)
-        Th.Join()
+        Dim LoginThread As New Thread(AddressOf ShowLogin)
+        LoginThread.SetApartmentState(ApartmentState.STA)
+        LoginThread.Start(Result)
+        LoginThread.Join()
         Return Result(0) = Windows.Forms.DialogResult.OK
     End Function
 End Class
