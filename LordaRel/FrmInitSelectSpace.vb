@@ -1,4 +1,3 @@
-Imports Quasavel.Live.Resource
 Imports Quasavel.IPCCore
 Imports System.Windows.Forms
 

@@ -1,4 +1,3 @@
-Imports Quasavel.Live.Resource
 
 ''' <summary>
 ''' Modal prompt for one line of text. Reason sets the explanation shown above the box.

@@ -1,4 +1,3 @@
-Imports Quasavel.Live.Resource
 
 ''' <summary>
 ''' The overall bar counts each installed component as an even share of the download size.

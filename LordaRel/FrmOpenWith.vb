@@ -1,6 +1,4 @@
 Imports Quasavel
-Imports Quasavel.Drawing
-Imports Quasavel.IO
 Imports Quasavel.Win32
 
 Imports System.IO
